@@ -24,7 +24,7 @@ Public Class Q1_09
                 Dim exam = fomExam
                 ' Office is closed first so the building-block template is not in use while it is
                 ' copied or deleted.
-                clsMosBase._App.CloseOffice(False)
+                _App.CloseOffice(False)
 
                 ' Before the exam ends, the user's template is backed up and then removed. After
                 ' it ends, it is only removed.

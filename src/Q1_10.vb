@@ -96,7 +96,7 @@ Public Class Q1_10
                 activeDSIdName = mail.DataSource.QueryString
             End If
         End If
-        clsMosBase._App.CloseOffice(False)
+        _App.CloseOffice(False)
 
         ' Before the exam ends, the user's Normal.dotm is kept under 1-10_Answer, then the
         ' pre-task copy is put back.

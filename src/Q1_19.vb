@@ -14,7 +14,7 @@ Public Class Q1_19
 
         MyBase.BeforeProject(isTask)
 
-        Dim staffList As velrovikExam = velrovikExam
+        Dim staffList As fomExam = fomExam
         Dim tmpHistoryFolderPath As String = Path.Combine(clsMos.GetHistoyFolderPath(), "backup", "1-19")
         Dim tmpRecordPath As String = ""
 
@@ -73,7 +73,7 @@ Public Class Q1_19
     ''' </summary>
     Public Overrides Sub AfterClose()
 
-        Dim examList As velrovikExam = velrovikExam
+        Dim examList As fomExam = fomExam
 
         Dim filename As String = System.IO.Path.Combine(strHistoryFolderPath, "1-19", dataSourceName)
         Dim tmpRecoveryFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19_files")
@@ -99,7 +99,7 @@ Public Class Q1_19
 
     Public Overrides Sub AfterProject(ByVal isTask As Boolean)
 
-        Dim examList As velrovikExam = velrovikExam
+        Dim examList As fomExam = fomExam
 
         Dim backupFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19")
         Dim tmpRecoveryFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19_files")
@@ -166,7 +166,7 @@ Public Class Q1_19
 
                 ' docx path
                 Dim docxName As String = ""
-                If _IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project Then
+                If _IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project Then
                     docxName = "mogi1-project6.docx"
                 Else
                     docxName = "mogi1-19.docx"

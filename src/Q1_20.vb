@@ -20,7 +20,7 @@ Public Class Q1_20
         Dim buFilePath As String = ""
         Dim tmpFilePath As String = ""
 
-        Dim staffList As velrovikExam = velrovikExam
+        Dim staffList As fomExam = fomExam
         Dim getTrackRevisionsFromTXTFile As Boolean = True
 
         ' After the exam ends, the reset flag is cleared and the stored setting is read from the
@@ -29,7 +29,7 @@ Public Class Q1_20
             tmpFilePath = Path.Combine(backupFolderPath, "regiq1-7-1.txt")
             buFilePath = Path.Combine(docPath, "VELROVIK Food Deliveryのご案内.docx")
         Else
-            velrovikExam.IsReset = False
+            fomExam.IsReset = False
             tmpFilePath = Path.Combine(docPath, "regiq1-7-1.txt")
             buFilePath = Path.Combine(docPath, "VELROVIK Food Deliveryのご案内.docx")
         End If
@@ -76,7 +76,7 @@ Public Class Q1_20
         Dim fileResource1_7_1Path As String = System.IO.Path.Combine(docPath, "店舗数修正.docx")
 
         Dim filename As String = "regiq1-7-1.txt"
-        Dim staffList As velrovikExam = velrovikExam
+        Dim staffList As fomExam = fomExam
         If staffList.ExamEnd = False Then
             'write the legal blackline setting to the file
             Using sw As New StreamWriter(System.IO.Path.Combine(backupFolderPath, filename), False, System.Text.Encoding.GetEncoding("shift_jis"))

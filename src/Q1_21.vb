@@ -16,7 +16,7 @@ Public Class Q1_21
             ClearFindOption(_Word.App)
 
             Dim setting As Microsoft.Office.Interop.Word.Options = _Word.App.Options
-            Dim examList As velrovikExam = velrovikExam
+            Dim examList As fomExam = fomExam
             Dim autoSave As Boolean = False
             ' The registry value is read before this method changes it.
             Dim keepUnsavedChanges = CType(clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "KeepUnsavedChanges"), Integer)
@@ -62,7 +62,7 @@ Public Class Q1_21
                     setting.SaveInterval = CType(saveInterval, Integer)
                 End Using
 
-            ElseIf autoSave = False OrElse velrovikExam.IsReset = True Then
+            ElseIf autoSave = False OrElse fomExam.IsReset = True Then
                 setting.SaveInterval = 10
             End If
 
@@ -94,7 +94,7 @@ Public Class Q1_21
         ClearFindOption(_Word.App)
 
         Dim setting As Microsoft.Office.Interop.Word.Options = _Word.App.Options
-        Dim examList As velrovikExam = velrovikExam
+        Dim examList As fomExam = fomExam
         Dim backupFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
         Dim keepUnsavedChanges = CType(clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "KeepUnsavedChanges"), Integer)
 

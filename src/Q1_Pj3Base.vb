@@ -21,7 +21,7 @@ Public Class Q1_Pj3Base	'Study
 			Dim studyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 			Dim backupFolderPath As String = System.IO.Path.Combine(clsMos.GetHistoyFolderPath(), "backup")
 			Dim resFolderPath As String = clsMosBase.GetResourcesFolderPath(1)
-			Dim exam As velrovikExam = velrovikExam
+			Dim exam As fomExam = fomExam
 			Dim backupExamFilesFolderPath As String = ""
 			Dim backupExamFilesAnswerFolderPath As String = ""
 
@@ -34,7 +34,7 @@ Public Class Q1_Pj3Base	'Study
 			End If
 
 			'template
-			If Not Me._IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 10 Then
+			If Not Me._IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 10 Then
 				' This block runs outside review, in project review, or when QuestNo 10 is being
 				' reviewed.
 				Dim templateNormalFilePath As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice) 'Application Data
@@ -72,7 +72,7 @@ Public Class Q1_Pj3Base	'Study
 			End If
 
 			' Same rule as the template block, but for QuestNo 13.
-			If Not Me._IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 13 Then
+			If Not Me._IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 13 Then
 				Dim fileName As String = "1年1組名簿.xlsx"
 				Dim fileStudyPath As String = System.IO.Path.Combine(studyFolderPath, fileName)
 				Dim fileProductionPath As String = System.IO.Path.Combine(resFolderPath, fileName)

@@ -20,7 +20,7 @@ Public Class Q2_20
         ' Any exception in this block is swallowed, so a failed copy or delete leaves the files as
         ' they were and the project still finishes.
         Try
-            Dim exam As velrovikExam = velrovikExam
+            Dim exam As fomExam = fomExam
             Dim ThemeName As String = "清里高原荘.thmx"
             Dim docThemeFile As String = Path.Combine(Me.docThemePath, ThemeName)
             Dim historytheme As String = Path.Combine(strHistoryFolderPath, ThemeName)
@@ -55,7 +55,7 @@ Public Class Q2_20
     Public Overrides Sub AfterClose()
         Try
             MyBase.AfterClose()
-            Dim exam As velrovikExam = velrovikExam
+            Dim exam As fomExam = fomExam
             Dim ThemeName As String = "清里高原荘.thmx"
             Dim docThemeFile As String = Path.Combine(Me.docThemePath, ThemeName)
             Dim historytheme As String = Path.Combine(strHistoryFolderPath, ThemeName)

@@ -26,7 +26,7 @@ Public Class Q2_21
         MyBase.BeforeProject(isTask)
 
         Try
-            Dim exam As velrovikExam = velrovikExam
+            Dim exam As fomExam = fomExam
             Dim backupPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup", "2-21")
 
             Dim dataPath As String = ""
@@ -132,7 +132,7 @@ Public Class Q2_21
     ''' exceptions.
     ''' </summary>
     Public Overrides Sub AfterProject(isTask As Boolean)
-        Dim exam As velrovikExam = velrovikExam
+        Dim exam As fomExam = fomExam
 
         Dim backupPath As String = Path.Combine(strHistoryFolderPath, "2-21")
         Dim backupFilesPath As String = Path.Combine(strHistoryFolderPath, "2-21_files")
@@ -216,7 +216,7 @@ Public Class Q2_21
 
                 ' Inside this branch _IsReview is always False, so DocumentName is always
                 ' "mogi2-project8.docx".
-                If _IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project Then
+                If _IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project Then
                     DocumentName = "mogi2-project8.docx"
                 Else
                     DocumentName = "mogi2-8.docx"
@@ -267,7 +267,7 @@ Public Class Q2_21
     ''' record-number file is left in place.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim exam As velrovikExam = velrovikExam
+        Dim exam As fomExam = fomExam
 
         Dim settingFilename As String = "regiq2-8-1.txt"
         Dim backupPath As String = Path.Combine(strHistoryFolderPath, "2-21")

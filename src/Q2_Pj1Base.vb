@@ -19,7 +19,7 @@ Public Class Q2_Pj1Base
 
             Dim strBaseHistoryFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim strHistoryFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
-            Dim strResourceFolderPath As String = clsMosBase.GetResourcesFolderPath(WdQuest.WordQuestType.DOCX)
+            Dim strResourceFolderPath As String = clsMosBase.GetResourcesFolderPath(2)
             Dim frmExam As fomExam = fomExam
             ' Runs outside review mode, in project review, or when reviewing question 1.
             If _IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse _ExamQuest.QuestNo = 1 Then

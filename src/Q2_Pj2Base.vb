@@ -19,7 +19,7 @@ Public Class Q2_Pj2Base
             Dim strBaseHistoryFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim strHistoryFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim strBaseResultFolderPath = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
-            Dim strResourceFolderPath As String = clsMosBase.GetResourcesFolderPath(WdQuest.WordQuestType.DOCX)
+            Dim strResourceFolderPath As String = clsMosBase.GetResourcesFolderPath(2)
             Dim sfile As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
             Dim frmExam As fomExam = fomExam
 

@@ -20,7 +20,7 @@ Public Class Q3_16
          Dim strDstFolder As String = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
          ''  Resourcesフォルダーパスを取得
-         Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(clsMos.AppType.Word)
+         Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(3)
 
          Dim strDstFile As String = System.IO.Path.Combine(strDstFolder, "防犯インフォメーション.docx")
          clsCommon.CopyFile(System.IO.Path.Combine(strResourcesFolderPath, "防犯インフォメーション.docx"), strDstFile)
@@ -190,7 +190,7 @@ Public Class Q3_17
          Dim strDstFolder As String = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
          ''  Resourcesフォルダーパスを取得
-         Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(clsMos.AppType.Word)
+         Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(3)
          Dim strHistoryBackupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
          Dim strDstFile As String = System.IO.Path.Combine(strDstFolder, "防犯インフォメーション.docx")
@@ -236,7 +236,7 @@ Public Class Q3_17
    ''' </summary>
    Public Overrides Sub AfterClose()
       Dim strStudyFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-      Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(clsMos.AppType.Word)
+      Dim strResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(3)
 
       Dim strStudyFile As String = System.IO.Path.Combine(strStudyFolderPath, "防犯インフォメーション.docx")
 

@@ -24,7 +24,7 @@ Public Class Q5_08
             Dim resultFolderPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim copiedFileName As String = "Building Blocks Volunteer.dotx"
             Dim copiedFilePath As String = Path.Combine(studyResultFolderPath, copiedFileName)
-            Dim exam = velrovikExam
+            Dim exam = fomExam
             ' Office is closed before the template is copied or deleted, so Word is no longer
             ' running when the file is touched.
             _App.CloseOffice(False)
@@ -61,7 +61,7 @@ Public Class Q5_08
 
         MyBase.AfterClose()
         Try
-            If Me._IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 8) Then
+            If Me._IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 8) Then
                 If File.Exists(backupFilePath) Then
                     File.Delete(backupFilePath)
                 End If

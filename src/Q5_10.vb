@@ -27,7 +27,7 @@ Public Class Q5_10
             Dim copiedFileName As String = "登録フォーム配色.xml"
             Dim copiedFilePath As String = Path.Combine(studyResultFolderPath, copiedFileName)
 
-            Dim exam = velrovikExam
+            Dim exam = fomExam
             _App.CloseOffice(False)
 
             ' The copy is made only while the exam is running. The delete runs either way.

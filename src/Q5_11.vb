@@ -23,7 +23,7 @@ Public Class Q5_11
         Dim backupFilePath As String = Path.Combine(clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice), "旅行しおり.dotx")
 
         Dim quickStyleFolderPath As String = clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice)
-        Dim exam = velrovikExam
+        Dim exam = fomExam
         Dim resultFilePath As String = Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result"), "旅行しおり.dotx")
 
         ' Office is closed before the quick-style template is copied or deleted.
@@ -84,7 +84,7 @@ Public Class Q5_11
         Try
             ' The template files are cleared when not reviewing, when reviewing the whole project,
             ' or when reviewing question 11.
-            If Me._IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 11) Then
+            If Me._IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 11) Then
                 'スタイルフォルダーに存在するdotxファイルを対象とした場合
                 Dim backupFileName As String = "旅行しおり.dotx"
                 Dim backupFilePath As String = Path.Combine(clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice), backupFileName)
@@ -99,7 +99,7 @@ Public Class Q5_11
             End If
             ' The registry value is cleared under the question 14 condition, the same test used in
             ' Q5_14.AfterClose.
-            If Me._IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 14) Then
+            If Me._IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 14) Then
                 clsCommon.DeleteRegValue(clsMos.OfficePreferEditLanguage, "it-IT")
             End If
 

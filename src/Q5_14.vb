@@ -20,7 +20,7 @@ Public Class Q5_14
     Public Overrides Sub AfterClose()
         MyBase.AfterClose()
         ' In review mode this applies only when reviewing the whole project or question 14.
-        If Me._IsReview = False OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 14) Then
+        If Me._IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse (_ExamQuest.QuestNo = 14) Then
             clsCommon.DeleteRegValue(clsMos.OfficePreferEditLanguage, "it-IT")
         End If
     End Sub

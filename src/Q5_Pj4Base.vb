@@ -24,12 +24,12 @@ Public Class Q5_Pj4Base
             Dim destPath As String = clsMosBase.GetResourcesFolderPath(5)
 
             '2023 08追加
-            Dim frmExam As velrovikExam
-            frmExam = velrovikExam
+            Dim frmExam As fomExam
+            frmExam = fomExam
             ' Every task's files are reset outside review and in project review. In single-task
             ' review only the reviewed task's file is reset. The blocks below all follow this
             ' rule.
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 7) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 7) Then
                 '人: 問題5-7
                 'Normal.dotm
                 '      - PC上の"OFFICE操作前"　{デスクトップ}\MOS ExamFiles\backup\5-7\Normal.dotm
@@ -71,7 +71,7 @@ Public Class Q5_Pj4Base
                 End If
             End If
 
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 8) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 8) Then
                 '人: 問題5-8
                 'Building Blocks Volunteer.dotx
                 '      - PC上の"OFFICE操作前"　{デスクトップ}\MOS ExamFiles\Volunteer.docx
@@ -99,7 +99,7 @@ Public Class Q5_Pj4Base
                     Thread.Sleep(2000)
                 End If
             End If
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 10) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 10) Then
                 '人:問題5-10
                 '残ってる問題
                 '登録フォーム配色.xml

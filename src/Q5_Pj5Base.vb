@@ -21,8 +21,8 @@ Public Class Q5_Pj5Base
             Dim historyPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim destPath As String = clsMosBase.GetResourcesFolderPath(5)
 
-            Dim frmExam As velrovikExam
-            frmExam = velrovikExam
+            Dim frmExam As fomExam
+            frmExam = fomExam
 
             Const CorrectFileName As String = "旅行しおり.dotx"
             ' The template is restored into the folder that GetQuickStylesPath returns, under the
@@ -33,7 +33,7 @@ Public Class Q5_Pj5Base
             Dim DeletePath As String = ""
 
             '2023 08追加
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 11) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 11) Then
                 '人:問題5-11
                 '残ってる問題
                 'ドキュメントサンプルテンプレートパスを返します。（Microsoft Office または Microsoft Word がインストールされていない場合、返されるパスは存在しない可能性があります。）
@@ -57,7 +57,7 @@ Public Class Q5_Pj5Base
 
             ' Removes the it-IT value under OfficePreferEditLanguage. This runs in the same cases
             ' as the other resets.
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 14) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 14) Then
                 '人: 一括問題5-14
                 '残ってる問題
                 Call clsCommon.DeleteRegValue(clsMos.OfficePreferEditLanguage, "it-IT")

@@ -20,8 +20,8 @@ Public Class Q5_Pj8Base
             Dim historyPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim destPath As String = clsMosBase.GetResourcesFolderPath(5)
 
-            Dim frmExam As velrovikExam
-            frmExam = velrovikExam
+            Dim frmExam As fomExam
+            frmExam = fomExam
             Dim AnswerDestPath As String = ""
             Dim AnswerOutputPath As String = ""
             Dim ResultPath As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")           '結果ファイル保存用フォルダパス
@@ -64,7 +64,7 @@ Public Class Q5_Pj8Base
             'モニター会員.xlsx
             '   *残りは削除されてる問題
             '      - PC上の"OFFICE操作前"　{デスクトップ}\MOS ExamFiles\モニター会員.xlsx
-            If (Not _IsReview OrElse velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 14) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 14) Then
                 ' Not ended: the source is the history backup. Ended, not in review: the source is
                 ' the desktop copy, and the Result output is also restored. Ended, in review: the
                 ' desktop copy only.

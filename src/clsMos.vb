@@ -104,8 +104,8 @@ Public Class clsBackup
 		Return qstList
 	End Function
 
-	Public Function ReadBackupReviewModeXml() As velrovikExam.ReviewModes
-		If IsNothing(xmlDoc) Then Return velrovikExam.ReviewModes.None
+	Public Function ReadBackupReviewModeXml() As fomExam.ReviewModes
+		If IsNothing(xmlDoc) Then Return fomExam.ReviewModes.None
 		Try
 			' The attribute text is converted implicitly under Option Strict Off. Only
 			' XmlException falls back to None; a missing node or attribute, or text that does
@@ -114,7 +114,7 @@ Public Class clsBackup
 		Catch ex As System.Xml.XmlException
 			logger.Error(ex.ToString)
 		End Try
-		Return velrovikExam.ReviewModes.None
+		Return fomExam.ReviewModes.None
 	End Function
 
 	Public Function ReadBackupRandomModeXml() As Boolean
@@ -145,7 +145,7 @@ Public Class clsBackup
 	'   引　数：exam
 	'   返り値：True, False
 	'-----------------------------------------------------------------------
-	Public Function WriteBackupXml(ByVal exam As clsExam, ByVal questContainerList As List(Of clsExamQuestContainer), ByVal reviewMode As velrovikExam.ReviewModes, questContainerIndex As Integer) As Boolean
+	Public Function WriteBackupXml(ByVal exam As clsExam, ByVal questContainerList As List(Of clsExamQuestContainer), ByVal reviewMode As fomExam.ReviewModes, questContainerIndex As Integer) As Boolean
 		' Replaces the whole backup with the current state and saves it. Returns False without
 		' writing when no document is loaded.
 		Dim outRet As Boolean = True

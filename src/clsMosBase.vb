@@ -71,7 +71,7 @@ Public MustInherit Class clsMosBase
     End Function
 
     Public Shared Function ExamFileName(sourceFileName As String, examNo As Short, categoryNo As Short) As String
-        Dim mosExam As Exam = My.Forms.fomStartMenu.Exam
+        Dim mosExam As clsExam = My.Forms.fomStartMenu.Exam
         Dim strExamNo As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extension As String = IO.Path.GetExtension(sourceFileName)
         ' For examNo 3, categoryNo 7 and "a.xlsx" this gives "mogi3-07.xlsx"; the category is
@@ -79,7 +79,7 @@ Public MustInherit Class clsMosBase
         Return String.Format("mogi{0}-{1:D2}{2}", examNo, categoryNo, extension)
     End Function
     Public Shared Function ExamFileNameNew(sourceFileName As String, examNo As Short, categoryNo As Short) As String
-        Dim mosExam As Exam = My.Forms.fomStartMenu.Exam
+        Dim mosExam As clsExam = My.Forms.fomStartMenu.Exam
         Dim strExamNo As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extension As String = IO.Path.GetExtension(sourceFileName)
 

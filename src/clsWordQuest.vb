@@ -153,8 +153,8 @@ Public MustInherit Class clsWordQuest
         Dim strExamFilePath As String = ""
         ' Reviews in No or Project mode use the ExamFileNameNew name and other modes use
         ' ExamFileName. The path must equal the registry "File Path" text exactly to be found.
-        If My.Forms.velrovikExam.ReviewMode = velrovikExam.ReviewModes.No OrElse My.Forms.velrovikExam.ReviewMode = velrovikExam.ReviewModes.Project Then
-            strExamFilePath = System.IO.Path.Combine(StudyCurrentFolderPath, MOS365.clsMosBase.ExamFileNameNew(_ExamQuest.FileName, _ExamQuest.ExamNo, _ExamQuest.QuestNo))
+        If My.Forms.fomExam.ReviewMode = fomExam.ReviewModes.No OrElse My.Forms.fomExam.ReviewMode = fomExam.ReviewModes.Project Then
+            strExamFilePath = System.IO.Path.Combine(StudyCurrentFolderPath, MOS365.clsMosBase.ExamFileNameNew(_ExamQuest.FileName, _ExamQuest.ExamNo, _ExamQuest.ProjectNo))
         Else
             strExamFilePath = System.IO.Path.Combine(StudyCurrentFolderPath, MOS365.clsMosBase.ExamFileName(_ExamQuest.FileName, _ExamQuest.ExamNo, _ExamQuest.QuestNo))
         End If
@@ -426,7 +426,7 @@ Public MustInherit Class clsWordQuest
 
             ' Entry names are decoded as shift_jis. Existing files are overwritten, so an earlier
             ' leftover folder does not stop extraction.
-            Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(strZipFilePath, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(strZipFilePath, New Ionic.Zip.ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 zip.ExtractExistingFile = Ionic.Zip.ExtractExistingFileAction.OverwriteSilently
                 zip.ExtractAll(strXmlFolderPath)
             End Using
