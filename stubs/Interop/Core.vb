@@ -22,6 +22,11 @@ Namespace Microsoft.Office.Core
 
     Public Class CommandBars
         Inherits Microsoft.Office.Interop.Word.StubCollection(Of CommandBar)
+
+        ' Word always has this bar; it is visible while a macro is being recorded.
+        Public Sub New()
+            List.Add(New CommandBar With {.Name = "Stop Recording"})
+        End Sub
     End Class
 
 End Namespace
