@@ -99,6 +99,10 @@ Public Class fomExam
         LeaveProject()
         _IsRunning = False
         ExamEnd = True
+        ' 試験中に退避した学習者の状態を、採点と結果のために学習フォルダと結果フォルダへ
+        Dim backupPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        clsMosBase.CopyDirectory(backupPath, _StudyFolderPath)
+        clsMosBase.CopyDirectory(backupPath, Path.Combine(Path.GetDirectoryName(_StudyFolderPath), "Result"))
         For Each container As clsExamQuestContainer In Containers
             _Current = container
             container.OpenQuests(Window, False, _StudyFolderPath)
