@@ -291,7 +291,7 @@ Public Class Q3_17
          Dim xNodeList2 As XmlNodeList = xDocNew.SelectNodes("//w:styles/w:style", nsmgr)
          Dim xNode2 As Xml.XmlNode
          For Each xNode2 In xNodeList2
-            If xNode2.Item("w:name").Attributes.Item("w:val").Value = "heading 1" AndAlso Not IsNothing(xNode2.Item("w:rPr")) Then
+            If xNode2.Item("w:name").Attributes("w:val").Value = "heading 1" AndAlso Not IsNothing(xNode2.Item("w:rPr")) Then
                ret.AddResult(xNode2.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:val").Value = "0C3512")
                ret.AddResult(xNode2.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:themeColor").Value = "accent3")
                ret.AddResult(xNode2.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:themeShade").Value = "80")
@@ -303,7 +303,7 @@ Public Class Q3_17
          Dim xNodeList As XmlNodeList = xmlDoc.SelectNodes("//w:styles/w:style", nsmgr)
          Dim xNode As Xml.XmlNode
          For Each xNode In xNodeList
-            If xNode.Item("w:name").Attributes.Item("w:val").Value = "heading 1" AndAlso Not IsNothing(xNode.Item("w:rPr")) Then
+            If xNode.Item("w:name").Attributes("w:val").Value = "heading 1" AndAlso Not IsNothing(xNode.Item("w:rPr")) Then
                ret.AddResult(xNode.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:val").Value = "0C3512")
                ret.AddResult(xNode.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:themeColor").Value = "accent3")
                ret.AddResult(xNode.Item("w:rPr").Item("w:color").Attributes.GetNamedItem("w:themeShade").Value = "80")

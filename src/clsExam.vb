@@ -6,7 +6,8 @@ Imports System.Xml
 ''' </summary>
 Public Class clsExam
     Public Property ExamNo As Short
-    Public Property Name As String = ""
+    ''' <summary>試験名 (text.xmlが無いのはランダム試験だけ)</summary>
+    Public Property Name As String = "ランダム試験"
     Public Property IsRandom As Boolean
     Public ReadOnly Property Quests As New List(Of clsExamQuest)
     ' 中断データの採点結果 (キー "試験番号-問題番号")
@@ -24,6 +25,29 @@ Public Class clsExam
             Next
         End If
         Return True
+    End Function
+
+    ''' <summary>
+    ''' ランダム試験：clsMosの出題パターンに従い、模擬試験ごとに決まった数のプロジェクトを除外分を除いて無作為に選ぶ
+    ''' </summary>
+    Public Shared Function CreateRandom(random As Random) As clsExam
+        Dim exam As New clsExam With {.ExamNo = clsMos.ExamRandomNo, .IsRandom = True}
+        Dim patternNo As Integer = clsMos._RamdomMustSelectStandardPatterns
+        ' <模擬試験番号, プロジェクト番号> の除外
+        Dim excluded As New List(Of Tuple(Of Integer, Integer))
+        For Each pattern In clsMos._RamdomMustSelectQuestPatterns.Concat(clsMos._RamdomBanSelectQuestPatterns)
+            If pattern.Item1 = patternNo Then excluded.AddRange(pattern.Item2)
+        Next
+        Dim projectIndex As Integer = 0
+        For Each examCount As KeyValuePair(Of Integer, Integer) In clsMos._RamdomQuestPatterns(patternNo - 1)
+            Dim examNode As XmlNode = clsXml.GetRootNode(clsXml.LoadXml(clsMos.GetExamTextFilePath(examCount.Key), False))
+            Dim projects = examNode.SelectNodes("project").Cast(Of XmlNode).Where(Function(p) Not excluded.Contains(Tuple.Create(examCount.Key, CInt(p.Attributes("no").Value))))
+            For Each projectNode As XmlNode In projects.OrderBy(Function(p) random.Next()).Take(examCount.Value).ToList()
+                projectIndex += 1
+                exam.AddProject(examNode, projectNode, projectIndex)
+            Next
+        Next
+        Return exam
     End Function
 
     ''' <summary>

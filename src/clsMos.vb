@@ -110,7 +110,7 @@ Public Class clsBackup
 			' The attribute text is converted implicitly under Option Strict Off. Only
 			' XmlException falls back to None; a missing node or attribute, or text that does
 			' not convert, throws to the caller.
-			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes.Item("reviewMode").Value
+			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes("reviewMode").Value
 		Catch ex As System.Xml.XmlException
 			logger.Error(ex.ToString)
 		End Try
@@ -122,7 +122,7 @@ Public Class clsBackup
 		Try
 			' Reads back the exam.IsRandom value written by WriteBackupXml, with the same
 			' conversion and exception rules as the review mode.
-			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes.Item("randomMode").Value
+			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes("randomMode").Value
 		Catch ex As System.Xml.XmlException
 			logger.Error(ex.ToString)
 		End Try
@@ -133,7 +133,7 @@ Public Class clsBackup
 		Try
 			' Reads back the questContainerIndex written by WriteBackupXml, with the same
 			' conversion and exception rules.
-			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes.Item("questContainerIndex").Value
+			Return clsXml.GetRootNode(xmlDoc).Item("questContainer").Attributes("questContainerIndex").Value
 		Catch ex As System.Xml.XmlException
 			logger.Error(ex.ToString)
 		End Try

@@ -68,12 +68,11 @@ Public Class fomExam
         _StudyFolderPath = studyFolderPath
         ExamEnd = False
         NoScoringEnd = False
-        ReviewMode = ReviewModes.None
         _IsTask = False
         _IsRunning = True
         _NextButton.Visible = True
         _EndButton.Text = "試験終了"
-        OpenProject(isRestore, False)
+        OpenProject(Containers(containerIndex), isRestore, False)
         If Not isRestore Then SaveUserSettings()
     End Sub
 
@@ -89,7 +88,7 @@ Public Class fomExam
         ContainerIndex += 1
         Dim backup As New clsBackup
         backup.WriteBackupXml(Exam, Containers, ReviewMode, ContainerIndex)
-        OpenProject(False, False)
+        OpenProject(Containers(ContainerIndex), False, False)
     End Sub
 
     ''' <summary>
@@ -108,7 +107,7 @@ Public Class fomExam
             container.OpenQuests(Window, False, _StudyFolderPath)
             Dim first As clsOfficeQuest = container.QuestObjects(0)
             first.BeforeOpen(False)
-            Dim docPath As String = Path.Combine(_StudyFolderPath, DocumentName())
+            Dim docPath As String = CopyDocument(False)
             Window.OpenFile(docPath)
             first.BeforeProject(False)
             MarkProject(docPath)
@@ -132,15 +131,54 @@ Public Class fomExam
         backup.WriteBackupXml(Exam, Containers, ReviewMode, ContainerIndex)
     End Sub
 
+    ''' <summary>
+    ''' 試験後に1問(isTask)またはその問題のプロジェクトを元の文書からやり直す
+    ''' </summary>
+    Public Sub StartReview(quest As clsExamQuest, isTask As Boolean)
+        _IsTask = isTask
+        ReviewMode = If(isTask, ReviewModes.Target, ReviewModes.Project)
+        Dim container As clsExamQuestContainer = Containers.Find(Function(c) c.Quests.Contains(quest))
+        If isTask Then
+            container = New clsExamQuestContainer With {.ExamNo = quest.ExamNo, .ProjectNo = quest.ProjectNo}
+            container.Quests.Add(quest)
+        End If
+        OpenProject(container, False, True)
+        _NextButton.Visible = False
+        _EndButton.Text = "復習終了"
+        ExamListForm.Hide()
+        Show()
+    End Sub
+
+    ''' <summary>
+    ''' 復習を採点して終え、結果を表示する
+    ''' </summary>
+    Public Sub EndReview()
+        Dim first As clsOfficeQuest = _Current.QuestObjects(0)
+        first.Save()
+        MarkProject(Path.Combine(_StudyFolderPath, DocumentName()))
+        first.BeforeClose()
+        first.AfterClose()
+        ReviewMode = ReviewModes.None
+        _IsTask = False
+        ShowResults()
+    End Sub
+
     ' 文書を学習フォルダにコピーして開き、プロジェクト(1問)を始める
-    Private Sub OpenProject(isRestore As Boolean, isOverwrite As Boolean)
-        If Not _IsTask Then _Current = Containers(ContainerIndex)
+    Private Sub OpenProject(container As clsExamQuestContainer, isRestore As Boolean, isOverwrite As Boolean)
+        _Current = container
         _Current.OpenQuests(Window, ReviewMode <> ReviewModes.None, _StudyFolderPath)
         Dim first As clsOfficeQuest = _Current.QuestObjects(0)
         first.BeforeOpen(isRestore)
+        Window.OpenFile(CopyDocument(isOverwrite))
+        first.AfterLoad(False)
+        first.BeforeProject(_IsTask)
+        ShowProject()
+    End Sub
+
+    ' 元の文書と問題ごとの添付ファイルを学習フォルダにコピーする (学習者のファイルがあればそのまま)
+    Private Function CopyDocument(isOverwrite As Boolean) As String
         Dim docPath As String = Path.Combine(_StudyFolderPath, DocumentName())
         If isOverwrite OrElse Not File.Exists(docPath) Then clsCommon.CopyFile(DocumentSourcePath(), docPath)
-        ' 問題ごとの添付ファイル (学習者のファイルがあればそのまま)
         For Each quest As clsExamQuest In _Current.Quests
             Dim folderPath As String = clsWordQuest.GetExamFileDirectory(quest.ExamNo, quest.QuestNo)
             If Not Directory.Exists(folderPath) Then Continue For
@@ -149,11 +187,8 @@ Public Class fomExam
                 If Not File.Exists(studyFilePath) Then clsCommon.CopyFile(filePath, studyFilePath)
             Next
         Next
-        Window.OpenFile(docPath)
-        first.AfterLoad(False)
-        first.BeforeProject(_IsTask)
-        ShowProject()
-    End Sub
+        Return docPath
+    End Function
 
     Private Sub LeaveProject()
         Dim first As clsOfficeQuest = _Current.QuestObjects(0)
@@ -214,7 +249,7 @@ Public Class fomExam
 
     Private Sub ShowProject()
         _Title.Text = String.Format("{0}  プロジェクト {1} / {2}", Exam.Name, ContainerIndex + 1, Containers.Count)
-        If _IsTask Then _Title.Text = String.Format("{0}  復習", Exam.Name)
+        If ReviewMode <> ReviewModes.None Then _Title.Text = String.Format("{0}  復習", Exam.Name)
         Dim lines As New List(Of String)
         For Each quest As clsExamQuest In _Current.Quests
             lines.Add(String.Format("{0}-{1:D2}  {2}", quest.ExamNo, quest.QuestNo, quest.Text))
@@ -232,17 +267,30 @@ Public Class fomExam
         list.Columns.Add("結果", 80)
         list.Columns.Add("指示", 600)
         For Each quest As clsExamQuest In Exam.Quests
-            list.Items.Add(New ListViewItem(New String() {String.Format("{0}-{1:D2}", quest.ExamNo, quest.QuestNo), If(quest.IsRight, "正解", "不正解"), quest.Text}))
+            list.Items.Add(New ListViewItem(New String() {String.Format("{0}-{1:D2}", quest.ExamNo, quest.QuestNo), If(quest.IsRight, "正解", "不正解"), quest.Text}) With {.Tag = quest})
         Next
         Dim score As New Label With {.Dock = DockStyle.Top, .Text = String.Format("得点 {0} / {1}", Exam.Score, Exam.Quests.Count)}
-        ExamListForm.Controls.AddRange(New Control() {list, score})
+        Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 40}
+        For Each isTask As Boolean In {True, False}
+            Dim review As New Button With {.Text = If(isTask, "この問題を復習", "このプロジェクトを復習"), .AutoSize = True}
+            Dim forTask As Boolean = isTask
+            AddHandler review.Click, Sub()
+                                         If list.SelectedItems.Count > 0 Then StartReview(list.SelectedItems(0).Tag, forTask)
+                                     End Sub
+            buttons.Controls.Add(review)
+        Next
+        ExamListForm.Controls.AddRange(New Control() {list, score, buttons})
         ExamListForm.Size = New Size(800, 500)
         ExamListForm.Show()
         Hide()
     End Sub
 
     Private Sub _EndButton_Click(sender As Object, e As EventArgs)
-        If MessageBox.Show("試験を終了して採点しますか?", clsMos.AppConstName, MessageBoxButtons.YesNo) = DialogResult.Yes Then EndExam()
+        If ReviewMode <> ReviewModes.None Then
+            EndReview()
+        ElseIf MessageBox.Show("試験を終了して採点しますか?", clsMos.AppConstName, MessageBoxButtons.YesNo) = DialogResult.Yes Then
+            EndExam()
+        End If
     End Sub
 
     Private Sub _FormClosing(sender As Object, e As FormClosingEventArgs)

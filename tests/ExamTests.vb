@@ -3,13 +3,16 @@ Imports System.IO
 ''' <summary>
 ''' スタートメニューから模擬試験を受け、学習者として答えて終了し、採点結果を確かめる
 ''' </summary>
-Public Class ExamTests
+Partial Public Class ExamTests
     Implements IDisposable
 
     Private _Menu As New fomStartMenu
 
+    ' 前の試験の中断データと退避した状態を残さない
     Public Sub New()
         clsBackup.DeleteBackupXml()
+        Dim backupPath As String = Path.Combine(clsMos.GetHistoyFolderPath(), "backup")
+        If Directory.Exists(backupPath) Then Directory.Delete(backupPath, True)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -47,9 +50,23 @@ Public Class ExamTests
         End Using
     End Sub
 
+    Private Const W As String = "xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main"""
+
     Private Shared Function Body(paragraphs As String) As String
-        Return "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" & paragraphs & "</w:body></w:document>"
+        Return "<w:document " & W & "><w:body>" & paragraphs & "</w:body></w:document>"
     End Function
+
+    ' 段落中のフィールド (コードと表示結果)
+    Private Shared Function Field(code As String, result As String) As String
+        Return "<w:r><w:fldChar w:fldCharType=""begin""/></w:r><w:r><w:instrText xml:space=""preserve"">" & code & "</w:instrText></w:r>" &
+            "<w:r><w:fldChar w:fldCharType=""separate""/></w:r><w:r><w:t>" & result & "</w:t></w:r><w:r><w:fldChar w:fldCharType=""end""/></w:r>"
+    End Function
+
+    ' 学習者がWordから保存したファイル (テーマ、スタイルセットなど)
+    Private Shared Sub SaveUserFile(filePath As String, Optional text As String = "")
+        Directory.CreateDirectory(Path.GetDirectoryName(filePath))
+        File.WriteAllText(filePath, text)
+    End Sub
 
     Private Function IsRight(questNo As Integer) As Boolean
         Return Exam.Exam.Quests.Find(Function(q) q.QuestNo = questNo).IsRight
@@ -64,9 +81,78 @@ Public Class ExamTests
         Word.Options.SaveInterval = 0
         Exam.EndExam()
         Assert.True(Exam.ExamEnd)
-        Console.Error.WriteLine(String.Join(",", Exam.Exam.Quests.ConvertAll(Function(q) q.QuestNo & ":" & q.IsRight)))
         Assert.True(IsRight(2), "2")
         Assert.True(IsRight(21), "21")
         Assert.False(IsRight(16), "16")
+    End Sub
+
+    <Fact>
+    Public Sub MockExam2()
+        _Menu.StartExam(2)
+        GoToProject(2)
+        SaveDocument("word/document.xml", Body("<w:p><w:r><w:rPr><w:lang w:val=""es-ES""/></w:rPr><w:t>Boda de otoño</w:t></w:r></w:p>"))
+        GoToProject(6)
+        SaveDocument("word/document.xml", Body("<w:p><w:r><w:pict><v:shape xmlns:v=""urn:schemas-microsoft-com:vml""><v:textbox><w:txbxContent><w:p>" &
+            "<w:fldSimple w:instr="" USERINITIALS   \* MERGEFORMAT ""><w:r><w:t>KY</w:t></w:r></w:fldSimple></w:p></w:txbxContent></v:textbox></v:shape></w:pict></w:r></w:p>"))
+        GoToProject(8)
+        SaveDocument("word/document.xml", Body("<w:p><w:pPr><w:sectPr><w:footerReference w:type=""default""/></w:sectPr></w:pPr></w:p>" &
+            "<w:p><w:r><w:t>知的財産権</w:t></w:r></w:p><w:sectPr><w:footerReference w:type=""default""/><w:lnNumType w:countBy=""1"" w:restart=""continuous""/></w:sectPr>"))
+        Exam.EndExam()
+        Assert.True(IsRight(5), "2-05 タイトルをスペイン語に")
+        Assert.True(IsRight(25), "2-25 行番号を解除・前のセクションから継続")
+        Assert.False(IsRight(19), "2-19 USERNAMEでなくUSERINITIALSを挿入")
+    End Sub
+
+    <Fact>
+    Public Sub MockExam3()
+        Dim theme As String = Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "参加者募集.thmx")
+        _Menu.StartExam(3)
+        GoToProject(6)
+        SaveDocument("word/styles.xml", "<w:styles " & W & "/>",
+                     "word/document.xml", Body("<w:p><w:r><w:t>防犯インフォメーション</w:t></w:r></w:p><w:sectPr><w:lnNumType w:countBy=""1"" w:restart=""newSection""/></w:sectPr>"))
+        GoToProject(7)
+        SaveUserFile(theme)
+        SaveDocument("word/document.xml", Body(""),
+                     "word/vbaData.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><wne:vbaSuppData xmlns:wne=""http://schemas.microsoft.com/office/word/2006/wordml"">" &
+                     "<wne:mcds><wne:mcd wne:macroName=""PROJECT.NEWMACROS.表題"" wne:name=""Project.NewMacros.表題""/></wne:mcds></wne:vbaSuppData>")
+        Exam.EndExam()
+        File.Delete(theme)
+        Assert.True(IsRight(18), "3-18 行番号をセクションごとに振り直す")
+        Assert.True(IsRight(24), "3-24 テーマを参加者募集として保存")
+        Assert.False(IsRight(21), "3-21 マクロ名がタイトルでなく表題")
+    End Sub
+
+    <Fact>
+    Public Sub MockExam4()
+        Dim fonts As String = Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Fonts", "レシピ.xml")
+        _Menu.StartExam(4)
+        SaveUserFile(fonts, "<a:fontScheme xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"" name=""レシピ"">" &
+                     "<a:majorFont><a:latin typeface=""""/><a:ea typeface=""ＭＳ ゴシック""/></a:majorFont></a:fontScheme>")
+        GoToProject(5)
+        SaveUserFile(Path.Combine(clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice), "給食試食会.dotx"))
+        GoToProject(8)
+        SaveDocument("word/document.xml", Body("<w:p><w:r><w:t>今月のおすすめ（</w:t></w:r><w:sdt><w:sdtPr><w:date w:fullDate=""2024-10-01T00:00:00Z"">" &
+            "<w:dateFormat w:val=""M月""/><w:lid w:val=""ja-JP""/><w:storeMappedDataAs w:val=""dateTime""/><w:calendar w:val=""japan""/></w:date></w:sdtPr>" &
+            "<w:sdtContent><w:r><w:t>10月</w:t></w:r></w:sdtContent></w:sdt><w:r><w:t>）</w:t></w:r></w:p>"))
+        Exam.EndExam()
+        File.Delete(fonts)
+        Assert.True(IsRight(16), "4-16 スタイルセットを給食試食会として保存")
+        Assert.True(IsRight(23), "4-23 日付コンテンツコントロール")
+        Assert.False(IsRight(4), "4-04 見出しのフォントがＭＳ Ｐゴシックでない")
+    End Sub
+
+    <Fact>
+    Public Sub MockExam5()
+        _Menu.StartExam(5)
+        GoToProject(5)
+        SaveDocument("word/document.xml", Body("<w:p>" & Field(" AUTHOR  \* Lower  \* MERGEFORMAT ", "kanto union") & "</w:p>" &
+            "<w:p><w:r><w:t xml:space=""preserve"">乾杯は </w:t></w:r><w:r><w:rPr><w:lang w:val=""it-IT""/></w:rPr><w:t>vino rosso</w:t></w:r></w:p>"))
+        GoToProject(8)
+        Dim greeting As String = "<w:p>" & Field(" MERGEFIELD 氏名 ", "«氏名»") & "<w:r><w:t xml:space=""preserve""> 様</w:t></w:r></w:p>"
+        SaveDocument("word/document.xml", Body(greeting & greeting))
+        Exam.EndExam()
+        Assert.True(IsRight(14), "5-14 vino rossoをイタリア語に")
+        Assert.True(IsRight(25), "5-25 差し込みフィールド氏名と様")
+        Assert.False(IsRight(12), "5-12 AUTHORを小文字で挿入")
     End Sub
 End Class
