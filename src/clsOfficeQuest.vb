@@ -104,15 +104,18 @@ Public MustInherit Class clsOfficeQuest
         Return text.Contains(part)
     End Function
 
+    ''' <summary>
+    ''' 文字列の比較。前後の空白は無視する
+    ''' </summary>
     Public Shared Function CompStr(text1 As String, text2 As String) As Boolean
-        Return String.Equals(text1, text2)
+        Return text1.Trim() = text2.Trim()
     End Function
 
     ''' <summary>
     ''' コード行の比較。前後の空白は無視する
     ''' </summary>
     Public Shared Function CompCode(codeLine As String, rightLine As String) As Boolean
-        Return codeLine.Trim() = rightLine.Trim()
+        Return CompStr(codeLine, rightLine)
     End Function
 
     ''' <summary>
