@@ -19,6 +19,19 @@ Partial Public Class ExamTests
     End Sub
 
     <Fact>
+    Public Sub DiscardAnInterruptedExam()
+        _Menu.StartExam(1)
+        Exam.NextProject()
+        Exam.Close()
+        Dim buildingBlocks As String = Path.Combine(clsMos.GetHistoyFolderPath(), "backup", "Building Blocks Food.dotx")
+        Assert.True(clsBackup.IsExist)
+        Assert.True(File.Exists(buildingBlocks))
+        _Menu.DiscardExam()
+        Assert.False(clsBackup.IsExist)
+        Assert.False(File.Exists(buildingBlocks))
+    End Sub
+
+    <Fact>
     Public Sub ReviewATaskAndAProject()
         _Menu.StartExam(1)
         Exam.EndExam()

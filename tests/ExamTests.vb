@@ -16,7 +16,8 @@ Partial Public Class ExamTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        _Menu.ExamForm.Hide()
+        _Menu.ExamForm.ExamListForm.Dispose()
+        _Menu.ExamForm.Dispose()
         _Menu.StudyFolder.Close()
         _Menu.Dispose()
     End Sub
