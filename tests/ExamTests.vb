@@ -77,14 +77,15 @@ Partial Public Class ExamTests
     Public Sub MockExam1()
         _Menu.StartExam(1)
         GoToProject(5)
-        Word.ActiveDocument.AutoHyphenation = False
+        Word.ActiveDocument.AutoHyphenation = True
         GoToProject(8)
         Word.Options.SaveInterval = 0
         Exam.EndExam()
         Assert.True(Exam.ExamEnd)
         Assert.True(IsRight(2), "2")
+        Assert.True(IsRight(16), "1-16 保存した文書の自動ハイフネーション")
         Assert.True(IsRight(21), "21")
-        Assert.False(IsRight(16), "16")
+        Assert.False(IsRight(17), "1-17 索引項目を登録していない")
     End Sub
 
     <Fact>

@@ -79,10 +79,24 @@ Namespace Microsoft.Office.Interop.Word
                              Optional ByRef XMLTransform As Object = Nothing) As Document
             Dim file As String = CStr(FileName)
             If Not IO.File.Exists(file) Then Throw New IO.FileNotFoundException("The file does not exist.", file)
-            Dim doc As Document = AddDocument(file)
+            ' a file that a document was saved to, not replaced since, opens as that document was saved
+            Dim saved As Tuple(Of Document, Date) = Nothing
+            Dim doc As Document
+            If _Saved.TryGetValue(IO.Path.GetFullPath(file), saved) AndAlso saved.Item2 = IO.File.GetLastWriteTimeUtc(file) Then
+                doc = saved.Item1
+                doc._Documents = Me
+                List.Remove(doc)
+                List.Add(doc)
+                doc.SetFile(file)
+            Else
+                doc = AddDocument(file)
+            End If
             doc._SourcePath = file
             Return doc
         End Function
+
+        ' saved documents by file, with the file's time of that save; kept for the program's run
+        Friend Shared _Saved As New Dictionary(Of String, Tuple(Of Document, Date))(StringComparer.OrdinalIgnoreCase)
 
         Public Function Add(Optional ByRef Template As Object = Nothing, Optional ByRef NewTemplate As Object = Nothing, Optional ByRef DocumentType As Object = Nothing, Optional ByRef Visible As Object = Nothing) As Document
             Return AddDocument("Document" & (Count + 1))
@@ -183,8 +197,11 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         Private Sub CopySource(target As String)
-            If _SourcePath Is Nothing OrElse IO.Path.GetFullPath(_SourcePath) = IO.Path.GetFullPath(target) Then Return
-            IO.File.Copy(_SourcePath, target, True)
+            If _SourcePath Is Nothing Then Return
+            If IO.Path.GetFullPath(_SourcePath) <> IO.Path.GetFullPath(target) Then IO.File.Copy(_SourcePath, target, True)
+            IO.File.SetLastWriteTimeUtc(target, Date.UtcNow)
+            _SourcePath = target
+            Documents._Saved(IO.Path.GetFullPath(target)) = Tuple.Create(CType(Me, Document), IO.File.GetLastWriteTimeUtc(target))
         End Sub
 
         Friend Sub SetFile(fileName As String)
