@@ -82,10 +82,10 @@ Public Class Q4_02
                     If (InStr(r, "カレーベース") AndAlso paraIndex <> count) Then
                         If (InStr(numberOfPara.Item(paraIndex + 1).Range.Text, "あいびき肉") > 0) Then
                             Dim para As String = r
-                            ' InStr and Characters are both 1-based, so five characters from the
+                            ' InStr and Characters are both 1-based, so the six characters from the
                             ' match start are checked. Example: a match at 3 checks characters 3
-                            ' to 7.
-                            For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 3
+                            ' to 8.
+                            For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 4
                                 result.AddResult(.Paragraphs(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
                                 ' LineStyle 1 is a single-line border; the paragraph before
                                 ' "あいびき肉" must be bold and bordered.
@@ -95,7 +95,7 @@ Public Class Q4_02
                         End If
                     ElseIf (InStr(r, "カレーベース")) Then
                         Dim para As String = r
-                        For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 3
+                        For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 4
                             result.AddResult(Not numberOfPara.Item(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
                             result.AddResult(numberOfPara.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = 0)
                         Next
@@ -123,13 +123,14 @@ Public Class Q4_02
     Private Function _IsCode(codeLength As Integer, Optional ByVal explicit As Boolean = False) As Boolean
         Try
             With _Word.App.ActiveDocument
-                ' Reads the code of component 2 directly, not the module matched by name in Mark.
-                Dim codeString As List(Of String) = GetMacroCodeList(.VBProject.VBComponents.Item(2).CodeModule)
+                ' Reads the code of the NewMacros module, the one Mark matched by name.
+                Dim codeString As List(Of String) = GetMacroCodeList(.VBProject.VBComponents.Item("NewMacros").CodeModule)
                 Dim lineString As New List(Of String)
                 Dim tempLineString As New List(Of String)
 
-                ' Recordings longer than 54 lines are rejected before any comparison.
-                If codeLength > 54 Then
+                ' Recordings longer than 54 lines, or 55 with Option Explicit, are rejected before
+                ' any comparison.
+                If codeLength > If(explicit, 55, 54) Then
                     Return False
                 End If
 
@@ -218,7 +219,7 @@ Public Class Q4_02
                 If (codeLength = 54 + exti) Then
                     ' With these two blocks, the first body line is "With Selection.Font" either
                     ' way, so the second body line decides the order.
-                    If (codeString.Item(6 + exti) = "        .NameFarEast = ""+本文のフォント - 日本語") Then
+                    If (codeString.Item(6 + exti) = "        .NameFarEast = ""+本文のフォント - 日本語""") Then
                         For i = 0 To strwith1.Count - 1
                             lineString.Add(strwith1.Item(i))
                         Next

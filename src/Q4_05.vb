@@ -58,16 +58,17 @@ Public Class Q4_05
                     r.Close()
                 End Using
 
+                ' At exam end outside review, a source in the study folder is redirected to the
+                ' file of the same name in Result before its existence is checked.
+                If frm.ExamEnd AndAlso Not _IsReview AndAlso sr = IO.Path.Combine(path, "divinglist.xlsx") Then
+                    sr = sr.Replace(path, resultFolderPath)
+                End If
                 '必要なソースファイル名が取得できたときのみ実行
                 If Not String.IsNullOrEmpty(sr) AndAlso File.Exists(sr) AndAlso Not String.IsNullOrEmpty(config) Then
 
-                    ' Reconnects only at exam end outside review. A source in the study folder
-                    ' is redirected to the file of the same name in Result, and the document
-                    ' is saved so the link persists.
+                    ' Reconnects only at exam end outside review, and the document is saved so
+                    ' the link persists.
                     If frm.ExamEnd AndAlso Not _IsReview Then
-                        If sr = IO.Path.Combine(path, "divinglist.xlsx") Then
-                            sr = sr.Replace(path, resultFolderPath)
-                        End If
                         mm.OpenDataSource(sr, _
                          Format:=Missing.Value, _
                          ConfirmConversions:=Missing.Value, _
@@ -133,7 +134,7 @@ Public Class Q4_05
 
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

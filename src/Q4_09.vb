@@ -65,18 +65,18 @@ Public Class Q4_09
                         End Using
 
                         If String.IsNullOrEmpty(filePath) = False Then
+                            ' AfterProject removes the study copy of divinglist.xlsx, so at exam
+                            ' end outside review a source recorded there is redirected to the same
+                            ' name in the Result folder before its existence is checked.
+                            If exam.ExamEnd AndAlso _IsReview = False AndAlso filePath = IO.Path.Combine(path, "divinglist.xlsx") Then
+                                filePath = filePath.Replace(path, resultFolderPath)
+                            End If
                             If IO.File.Exists(filePath) Then
                                 If String.IsNullOrEmpty(strSql) = False Then
                                     ' A saved source is reopened only at exam end outside review.
                                     ' Otherwise the merge stays as the document already has it.
                                     If exam.ExamEnd Then
                                         If _IsReview = False Then
-                                            ' AfterProject removes the study copy of
-                                            ' divinglist.xlsx, so a source recorded there is
-                                            ' redirected to the same name in the Result folder.
-                                            If filePath = IO.Path.Combine(path, "divinglist.xlsx") Then
-                                                filePath = filePath.Replace(path, resultFolderPath)
-                                            End If
                                             .OpenDataSource(filePath, , , , , , , , , , , , strSql)
                                             doc.Save()
                                         End If
@@ -112,7 +112,7 @@ Public Class Q4_09
                 End With
 
             Catch ex As Exception
-
+                logger.Error(ex.ToString)
             End Try
         End If
 

@@ -175,6 +175,7 @@ Public Class Q4_10
                 End If
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

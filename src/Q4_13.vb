@@ -26,6 +26,7 @@ Public Class Q4_13
                 CopyFile(fileMatomeOrg, fileMatome)
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
     ''' <summary>
@@ -73,6 +74,7 @@ Public Class Q4_13
                 SetRegValue(clsMos.OfficeOptionsKey, "DontUpdateLinks", reg, Microsoft.Win32.RegistryValueKind.DWord)
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
 
@@ -109,7 +111,7 @@ Public Class Q4_13
         Dim bRtn As Boolean = False
 
         For i = 1 To doc.InlineShapes.Count
-            If doc.InlineShapes.Item(i).LinkFormat.SourceName = "問い合わせ.docx" Then
+            If Not IsNothing(doc.InlineShapes.Item(i).LinkFormat) AndAlso doc.InlineShapes.Item(i).LinkFormat.SourceName = "問い合わせ.docx" Then
                 ' The test looks at the last paragraph, not at the paragraph that holds the
                 ' matching shape.
                 If doc.Paragraphs.Last.Range.InlineShapes.Count = 1 Then

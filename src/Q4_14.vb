@@ -54,17 +54,17 @@ Public Class Q4_14
                     dataName = sr.ReadLine()
                     sr.Close()
                 End Using
+                ' At exam end outside review the workbook is looked for in the Result folder
+                ' instead of the study folder.
+                If objForm.ExamEnd AndAlso Not _IsReview AndAlso sourcePath = IO.Path.Combine(path, "会員リスト.xlsx") Then
+                    sourcePath = sourcePath.Replace(path, resultFolderPath)
+                End If
                 ' Nothing is reattached unless both lines are present and the source file
                 ' still exists.
                 If Not String.IsNullOrEmpty(sourcePath) AndAlso IO.File.Exists(sourcePath) AndAlso Not String.IsNullOrEmpty(dataName) Then
                     ' The data source is reopened and saved only at exam end and outside
                     ' review.
                     If objForm.ExamEnd AndAlso Not _IsReview Then
-                        ' At exam end the workbook is looked for in the Result folder instead
-                        ' of the study folder.
-                        If sourcePath = IO.Path.Combine(path, "会員リスト.xlsx") Then
-                            sourcePath = sourcePath.Replace(path, resultFolderPath)
-                        End If
                         oMM.OpenDataSource(sourcePath, SQLStatement:=dataName)
                         objDoc.Save()
                     End If
@@ -102,6 +102,7 @@ Public Class Q4_14
                 oMM.OpenDataSource(IO.Path.Combine(StudyCurrentFolderPath, "会員リスト.xlsx"), SQLStatement:="SELECT * FROM [会員リスト$]")
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

@@ -429,16 +429,15 @@ Public Class Q4_19
             If xnode Is Nothing Then
                 check = True
             Else
-                ' Only the literal "0" counts as enforcement off, so "false" or "off" give False.
-                ' A documentProtection element without w:enforcement throws here, which also gives
-                ' False.
-                If xnode.Attributes("w:enforcement").Value = "0" Then
+                ' Enforcement is off when w:enforcement is absent or holds "0", "false" or "off".
+                If xnode.Attributes("w:enforcement") Is Nothing OrElse {"0", "false", "off"}.Contains(xnode.Attributes("w:enforcement").Value) Then
                     check = True
                 End If
             End If
 
         Catch ex As Exception
             ' Any failure to read or parse the settings is treated as protection still on.
+            logger.Error(ex.ToString)
             Return False
         End Try
 

@@ -77,7 +77,7 @@ Public Class Q4_Pj2Base
                     'ファイルの上書き
                     CopyFile(Path.Combine(strSourceFolder2, "Normal.dotm"), normalFilePath)
 
-                ElseIf Not Directory.Exists(strSourceFolder1) AndAlso File.Exists(normalFilePath) Then
+                ElseIf Not File.Exists(Path.Combine(strSourceFolder1, "Normal.dotm")) AndAlso File.Exists(normalFilePath) Then
                     CopyFile(normalFilePath, Path.Combine(strSourceFolder2, "Normal.dotm"))
                 End If
 

@@ -351,7 +351,7 @@ Public Class Q4_Pj4Base
                     End If
                     ' The source is the history backup's 4-14_files during the exam and the study
                     ' folder's 4-14_files after it. The contents go into the study folder itself,
-                    ' not into a 4-14_files subfolder.
+                    ' not into a 4-14_files subfolder, and each folder in it is recreated there.
                     If System.IO.Directory.Exists(dirMai) Then
                         '直下にある可能性のあるファイルコピー
                         For Each z In System.IO.Directory.GetFiles(dirMai)
@@ -359,19 +359,16 @@ Public Class Q4_Pj4Base
                         Next
                         For Each y In System.IO.Directory.GetDirectories(dirMai)
                             Try
-                                ' CopyDirectory copies the contents of y into studyPath, so each
-                                ' subfolder's contents land directly in the study folder.
-                                ' Overwrite is off, so a name clash raises an error. That error is
-                                ' swallowed per subfolder, and the remaining subfolders still
-                                ' copy.
-                                My.Computer.FileSystem.CopyDirectory(y, studyPath)
+                                ' Each subfolder is recreated under the same name in the study
+                                ' folder, overwriting. An error is swallowed per subfolder, and
+                                ' the remaining subfolders still copy.
+                                My.Computer.FileSystem.CopyDirectory(y, System.IO.Path.Combine(studyPath, System.IO.Path.GetFileName(y)), True)
                             Catch ex As Exception
 
                             End Try
                         Next
                     End If
-                    ' The same one-level flattening applies here, with dirStudyResult as the
-                    ' target.
+                    ' The same restore applies here, with dirStudyResult as the target.
                     If System.IO.Directory.Exists(dirResult) Then
                         '直下にある可能性のあるファイルコピー
                         For Each z In System.IO.Directory.GetFiles(dirResult)
@@ -379,7 +376,7 @@ Public Class Q4_Pj4Base
                         Next
                         For Each y In System.IO.Directory.GetDirectories(dirResult)
                             Try
-                                My.Computer.FileSystem.CopyDirectory(y, dirStudyResult)
+                                My.Computer.FileSystem.CopyDirectory(y, System.IO.Path.Combine(dirStudyResult, System.IO.Path.GetFileName(y)), True)
                             Catch ex As Exception
 
                             End Try

@@ -127,9 +127,14 @@ Partial Public Class ExamTests
     <Fact>
     Public Sub MockExam4()
         Dim fonts As String = Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Fonts", "レシピ.xml")
+        Dim normal As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
+        SaveUserFile(normal, "利用者の標準テンプレート")
         _Menu.StartExam(4)
         SaveUserFile(fonts, "<a:fontScheme xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"" name=""レシピ"">" &
                      "<a:majorFont><a:latin typeface=""""/><a:ea typeface=""ＭＳ ゴシック""/></a:majorFont></a:fontScheme>")
+        ' 4-07で学習者が変えた標準テンプレートは、試験の後で利用者のものに戻る
+        GoToProject(2)
+        SaveUserFile(normal, "4-07で変更した標準テンプレート")
         GoToProject(5)
         SaveUserFile(Path.Combine(clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice), "給食試食会.dotx"))
         GoToProject(8)
@@ -138,6 +143,9 @@ Partial Public Class ExamTests
             "<w:sdtContent><w:r><w:t>10月</w:t></w:r></w:sdtContent></w:sdt><w:r><w:t>）</w:t></w:r></w:p>"))
         Exam.EndExam()
         File.Delete(fonts)
+        Dim normalText As String = File.ReadAllText(normal)
+        File.Delete(normal)
+        Assert.Equal("利用者の標準テンプレート", normalText)
         Assert.True(IsRight(16), "4-16 スタイルセットを給食試食会として保存")
         Assert.True(IsRight(23), "4-23 日付コンテンツコントロール")
         Assert.False(IsRight(4), "4-04 見出しのフォントがＭＳ Ｐゴシックでない")

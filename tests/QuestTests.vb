@@ -72,4 +72,129 @@ Public Class QuestTests
         task2.SetMark(False)
         Assert.Equal(isRight, quest.IsRight)
     End Sub
+
+    ' Option Explicitの後に罫線とフォントのダイアログを記録した55行のマクロと、太字で囲んだ「カレーベース」は正解
+    <Fact>
+    Public Sub MarkAcceptsTheRecordedMacroAfterOptionExplicit()
+        Dim window As New clsWordWindow
+        Dim doc As Word.Document = window.App.Documents.Add()
+        Dim studyPath As String = Path.Combine(Path.GetTempPath(), "mogi4-02")
+        Directory.CreateDirectory(Path.Combine(studyPath, "__" & doc.Name, "word"))
+        File.WriteAllText(Path.Combine(studyPath, "__" & doc.Name, "word", "vbaData.xml"), "<?xml version=""1.0""?><wne:vbaSuppData xmlns:wne=""http://schemas.microsoft.com/office/word/2006/wordml"">" &
+                          "<wne:mcds><wne:mcd wne:macroName=""PROJECT.NEWMACROS.文字書式設定""/></wne:mcds></wne:vbaSuppData>")
+        For Each text As String In {"カレーベースの作り方", "あいびき肉　200g"}
+            doc.Paragraphs.List.Add(New Word.Paragraph With {.Range = New Word.Range With {.Text = text}})
+        Next
+        For i As Integer = 1 To 6
+            Dim character As New Word.Range
+            character.Font.Bold = True
+            character.Font.Borders.List.Add(New Word.Border With {.LineStyle = 1})
+            doc.Paragraphs(1).Range.Characters.List.Add(character)
+        Next
+        Dim component As New Microsoft.Vbe.Interop.VBComponent With {.Name = "NewMacros"}
+        component.CodeModule.Name = "NewMacros"
+        component.CodeModule.AddFromString("Option Explicit
+Sub 文字書式設定()
+'
+' 文字書式設定 Macro
+'
+'
+    With Selection.Font
+        With .Borders(1)
+            .LineStyle = wdLineStyleSingle
+            .LineWidth = wdLineWidth050pt
+            .Color = wdColorAutomatic
+        End With
+        .Borders.Shadow = False
+    End With
+    With Options
+        .DefaultBorderLineStyle = wdLineStyleSingle
+        .DefaultBorderLineWidth = wdLineWidth050pt
+        .DefaultBorderColor = wdColorAutomatic
+    End With
+    With Selection.Font
+        .NameFarEast = ""+本文のフォント - 日本語""
+        .NameAscii = ""+本文のフォント""
+        .NameOther = ""+本文のフォント""
+        .Name = ""+本文のフォント - 日本語""
+        .Size = 10.5
+        .Bold = True
+        .Italic = False
+        .Underline = wdUnderlineNone
+        .UnderlineColor = wdColorAutomatic
+        .StrikeThrough = False
+        .DoubleStrikeThrough = False
+        .Outline = False
+        .Emboss = False
+        .Shadow = False
+        .Hidden = False
+        .SmallCaps = False
+        .AllCaps = False
+        .Color = wdColorAutomatic
+        .Engrave = False
+        .Superscript = False
+        .Subscript = False
+        .Spacing = 0
+        .Scaling = 100
+        .Position = 0
+        .Kerning = 1
+        .Animation = wdAnimationNone
+        .DisableCharacterSpaceGrid = False
+        .EmphasisMark = wdEmphasisMarkNone
+        .Ligatures = wdLigaturesNone
+        .NumberSpacing = wdNumberSpacingDefault
+        .NumberForm = wdNumberFormDefault
+        .StylisticSet = wdStylisticSetDefault
+        .ContextualAlternates = 0
+    End With
+End Sub")
+        doc.VBProject.VBComponents.List.AddRange({New Microsoft.Vbe.Interop.VBComponent With {.Name = "ThisDocument"}, component})
+        Dim quest = NewQuest(4, 2, 1, "mogi4-project1.docm")
+        Dim task As New Q4_02
+        task.Initialise(window, quest, False, studyPath)
+        task.SetMark(False)
+        Directory.Delete(studyPath, True)
+        Assert.True(quest.IsRight)
+    End Sub
+
+    ' 試験終了時、学習フォルダから退避した差し込みのブックは結果フォルダの同名のブックとしてつなぎ直す
+    <Fact>
+    Public Sub MergeSourceIsReopenedFromTheResultFolderAtExamEnd()
+        Using menu As New fomStartMenu
+            menu.StudyFolder.Open()
+            Dim studyPath As String = menu.StudyFolder.Path
+            Dim workbook As String = Path.Combine(Path.GetDirectoryName(studyPath), "Result", "divinglist.xlsx")
+            Directory.CreateDirectory(Path.GetDirectoryName(workbook))
+            File.WriteAllText(workbook, "")
+            Directory.CreateDirectory(Path.Combine(studyPath, "4-09"))
+            File.WriteAllLines(Path.Combine(studyPath, "4-09", "regiq4-2-5.txt"), {Path.Combine(studyPath, "divinglist.xlsx"), "SELECT * FROM [会員リスト$]"}, System.Text.Encoding.GetEncoding("shift_jis"))
+            Dim window As New clsWordWindow
+            window.App.Documents.Add()
+            Dim task As New Q4_09
+            task.Initialise(window, NewQuest(4, 9, 2, "mogi4-09.docm"), False, studyPath)
+            menu.ExamForm.ExamEnd = True
+            task.BeforeProject(True)
+            menu.ExamForm.ExamEnd = False
+            menu.StudyFolder.Close()
+            Assert.Equal(workbook, window.App.ActiveDocument.MailMerge.DataSource.Name)
+        End Using
+    End Sub
+
+    ' 4-14の退避にあるフォルダは、同じ名前のフォルダとして学習フォルダに戻す
+    <Fact>
+    Public Sub FolderInTheBackupIsRestoredAsAFolder()
+        Dim backupFolder As String = Path.Combine(clsMos.GetHistoyFolderPath(), "backup", "4-14_files", "宛名")
+        Directory.CreateDirectory(backupFolder)
+        File.WriteAllText(Path.Combine(backupFolder, "宛名.txt"), "")
+        Using menu As New fomStartMenu
+            menu.StudyFolder.Open()
+            Dim task As New Q4_14
+            task.Initialise(New clsWordWindow, NewQuest(4, 14, 4, "mogi4-project4.docx"), False, menu.StudyFolder.Path)
+            task.BeforeOpen()
+            Dim isRestored As Boolean = File.Exists(Path.Combine(menu.StudyFolder.Path, "宛名", "宛名.txt"))
+            menu.StudyFolder.Close()
+            Directory.Delete(Path.GetDirectoryName(backupFolder), True)
+            Assert.True(isRestored)
+        End Using
+    End Sub
 End Class
