@@ -39,9 +39,9 @@ Public Class Q3_03
                 xmlDoc.LoadXml(docParas.Item(nStart).Range.WordOpenXML)
                 '確認
                 Dim oDomNode As System.Xml.XmlNode = xmlDoc.SelectSingleNode("//w:p/w:pPr", xmlNamespaceManager)
-                ' pageBreakBefore must be the second child of w:pPr. If w:pPr is missing, the
+                ' pageBreakBefore must be a child of w:pPr. If w:pPr is missing, the
                 ' exception marks the task wrong.
-                clsResult.AddResult(oDomNode.ChildNodes(1).Name = "w:pageBreakBefore")
+                clsResult.AddResult(Not IsNothing(oDomNode("w:pageBreakBefore")))
             Else
                 clsResult.AddResult(False)
             End If

@@ -96,7 +96,7 @@ Public Class Q3_15
                     If examf.ExamListForm.Visible = True Then
                         examf.ExamListForm.Dispose()
                     End If
-                    _App.OpenFile(copyfromfile)
+                    _App.OpenFile(If(xmlflg, copyfromfile, copyfromfirstfileFullpath))
                 Else
                     ' If nothing could be opened, the answer file is reset from the template and
                     ' opened.
@@ -239,7 +239,7 @@ Public Class Q3_15
             xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(backupFullpath))
 
             rootNode = xmlDoc.SelectSingleNode("root")
-            projectNode = rootNode.SelectSingleNode("Exam3_Project1")
+            projectNode = rootNode.SelectSingleNode("Exam3_Project5")
             If IsNothing(projectNode) = False Then
                 taskNode = projectNode.SelectSingleNode("Task1")
             End If
@@ -261,6 +261,13 @@ Public Class Q3_15
             Dim examf As fomExam = My.Forms.fomExam
             Dim copyfromFullpath As String = ""
             Dim copytoFullpath As String = ""
+            If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
+                copyfromFullpath = IO.Path.Combine(StudyCurrentFolderPath, "mogi3-project5.docx")
+                copytoFullpath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data\3\mogi3-project5.docx")
+            Else
+                copyfromFullpath = IO.Path.Combine(StudyCurrentFolderPath, "mogi3-15.docx")
+                copytoFullpath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data\3\examfile\3-15.docx")
+            End If
             ' A missing base file counts as a failed check, but grading continues.
             If IO.File.Exists(copyfromFullpathBase) = False Then
                 result.AddResult(False)
@@ -270,13 +277,6 @@ Public Class Q3_15
                     If examf.ExamEnd = False Then
                         userfileName = .Name
                         writeToXML()
-                        If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
-                            copyfromFullpath = IO.Path.Combine(StudyCurrentFolderPath, "mogi3-project5.docx")
-                            copytoFullpath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data\5\mogi3-project5.docx")
-                        Else
-                            copyfromFullpath = IO.Path.Combine(StudyCurrentFolderPath, "mogi3-15.docx")
-                            copytoFullpath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data\3\examfile\3-15.docx")
-                        End If
                         ' While the exam runs, the base file is reopened with the given password.
                         ' If it fails to open that way, the check fails.
                         If IO.File.Exists(copyfromFullpathBase) Then

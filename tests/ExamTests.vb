@@ -122,6 +122,11 @@ Partial Public Class ExamTests
         Assert.True(IsRight(18), "3-18 行番号をセクションごとに振り直す")
         Assert.True(IsRight(24), "3-24 テーマを参加者募集として保存")
         Assert.False(IsRight(21), "3-21 マクロ名がタイトルでなく表題")
+        ' 試験後に新商品案内.docxが開けなければ、解答ファイルをひな形に戻して開き、それを採点する
+        Dim task15 As clsOfficeQuest = Exam.Containers.Find(Function(c) c.ProjectNo = 5).QuestObjects(0)
+        task15.BeforeProject(False)
+        task15.SetMark(False)
+        Assert.Equal("mogi3-project5.docx", Word.ActiveDocument.Name)
     End Sub
 
     <Fact>

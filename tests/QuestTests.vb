@@ -72,4 +72,21 @@ Public Class QuestTests
         task2.SetMark(False)
         Assert.Equal(isRight, quest.IsRight)
     End Sub
+
+    ' 改ページ位置の設定は段落書式のどの位置にあっても正解 (段落スタイルなし、次の段落と分離しない設定あり)
+    <Theory>
+    <InlineData("<w:pageBreakBefore/>")>
+    <InlineData("<w:pStyle w:val=""a3""/><w:keepNext/><w:pageBreakBefore/>")>
+    Public Sub MarkFindsPageBreakBeforeAmongParagraphProperties(pPr As String)
+        Dim window As New clsWordWindow
+        Dim para As New Word.Paragraph
+        para.Range.Text = "ドゥラメンテ元住吉" & vbCr
+        para.Range.WordOpenXML = "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p><w:pPr>" & pPr & "</w:pPr></w:p></w:body></w:document>"
+        window.App.Documents.Add().Paragraphs.List.Add(para)
+        Dim quest = NewQuest(3, 3, 1, "mogi3-project1.docx")
+        Dim task As New Q3_03
+        task.Initialise(window, quest, False, Path.GetTempPath())
+        task.SetMark(False)
+        Assert.True(quest.IsRight)
+    End Sub
 End Class
