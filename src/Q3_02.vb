@@ -75,6 +75,7 @@ Public Class Q3_02
                 End If
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

@@ -125,7 +125,7 @@ Public Class Q3_08
                     If Not n1.Item("w:instrText") Is Nothing Then
                         If n1.Item("w:instrText").InnerText.Trim.Length > 0 Then
                             ' Both the unquoted and the quoted field-code forms are accepted.
-                            If clsOfficeQuest.IsInnerStr(n1.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(n1.Item("w:instrText").InnerText.Trim, " MERGEFIELD ""氏名"" ") Then
+                            If clsOfficeQuest.IsInnerStr(n1.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(n1.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
                                 i = 1
                             End If
                         End If

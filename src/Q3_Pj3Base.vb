@@ -79,13 +79,12 @@ Public Class Q3_Pj3Base
                     Next sfilePath
 
                     Dim dir As String       'フォルダパス
-                    ' CopyDirectory copies each folder's contents straight into the work folder
-                    ' and throws if a file already exists there. Such failures are ignored per
-                    ' folder.
+                    ' Each folder is copied as a same-named folder in the work folder, overwriting
+                    ' files already there. Other failures are ignored per folder.
                     For Each dir In Directory.GetDirectories(strSubPath)
                         Try
                             ' フォルダコピー
-                            My.Computer.FileSystem.CopyDirectory(dir, workFolderPath)
+                            My.Computer.FileSystem.CopyDirectory(dir, Path.Combine(workFolderPath, Path.GetFileName(dir)), True)
                         Catch ex As Exception
                         End Try
                     Next
@@ -102,7 +101,7 @@ Public Class Q3_Pj3Base
                     For Each dir In Directory.GetDirectories(strSubPathResult)
                         Try
                             ' フォルダコピー
-                            My.Computer.FileSystem.CopyDirectory(dir, ResultFolderPath)
+                            My.Computer.FileSystem.CopyDirectory(dir, Path.Combine(ResultFolderPath, Path.GetFileName(dir)), True)
                         Catch ex As Exception
                         End Try
                     Next
