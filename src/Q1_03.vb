@@ -38,7 +38,7 @@ Public Class Q1_03
             Dim sourceFullPath As String = ""
 
             ' Mid-exam, the learner's current Normal.dotm is kept in backup "1-03_Answer". If that
-            ' folder is missing, Copy throws and the empty Catch skips every later step.
+            ' folder is missing, Copy throws and the Catch logs it and skips every later step.
             If exam.ExamEnd = False Then
                 If IO.File.Exists(NormalFullPath) = True Then
                     IO.File.Copy(NormalFullPath, IO.Path.Combine(resFolder1_03_Answer, "Normal.dotm"), True)
@@ -75,7 +75,7 @@ Public Class Q1_03
             End If
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub

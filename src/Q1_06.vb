@@ -52,14 +52,14 @@ Public Class Q1_06
         If exam.ExamEnd = False Then
             sourcePath = IO.Path.Combine(resFolder1_06Path, "Normal.dotm")
         Else
-            sourcePath = IO.Path.Combine(saveFolderPath, "1-6\Normal.dotm")
+            sourcePath = IO.Path.Combine(saveFolderPath, "1-06\Normal.dotm")
         End If
 
         'コピー
         If IO.File.Exists(sourcePath) = True Then
             IO.File.Copy(sourcePath, NormalFullPath, True)
         End If
-        If IO.Directory.Exists(resFolder1_06_AnswerPath) = True Then
+        If exam.ExamEnd AndAlso IO.Directory.Exists(resFolder1_06_AnswerPath) = True Then
             IO.Directory.Delete(resFolder1_06_AnswerPath, True)
         End If
         If exam.ExamEnd Then
@@ -182,7 +182,7 @@ Public Class Q1_06
 
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 End Class

@@ -76,7 +76,7 @@ Public Class Q1_09
                 End If
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

@@ -68,7 +68,7 @@ Public Class Q1_13
                     End If
                 End If
             Catch ex As Exception
-
+                logger.Error(ex.ToString)
             End Try
         End If
     End Sub

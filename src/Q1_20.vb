@@ -193,13 +193,15 @@ Public Class Q1_20
                 Dim rangeTableEnd As Long = tblA.Range.End
 
                 '「(2024年9月現在)」を挿入
+                Dim isDateFound As Boolean = False
                 For n As Integer = 1 To yokoCount
                     Dim rangeTableStart = yoko(n).Range.Text
                     If yoko(n).Range.Text = "（2024年9月現在）" + vbCr Then
-                        pResult.AddResult(True)
+                        isDateFound = True
                         Exit For
                     End If
                 Next
+                pResult.AddResult(isDateFound)
             Else
                 pResult.AddResult(False)
             End If

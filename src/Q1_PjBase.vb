@@ -62,7 +62,7 @@ Public Class Q1_Pj6Base
 							' the study folder root, not under a subfolder of the same name. A
 							' failure in one subfolder is caught so the remaining subfolders
 							' are still copied.
-							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderPath)
+							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderPath, True)
 						Catch ex As Exception
 
 						End Try
@@ -75,7 +75,7 @@ Public Class Q1_Pj6Base
 					Next
 					For Each dirName In Directory.GetDirectories(_ResultQuestPjFolder)
 						Try
-							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderResult)
+							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderResult, True)
 						Catch ex As Exception
 
 						End Try

@@ -75,8 +75,13 @@ Partial Public Class ExamTests
 
     <Fact>
     Public Sub MockExam1()
+        Dim normal As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
+        SaveUserFile(normal, "元のNormal")
         _Menu.StartExam(1)
+        GoToProject(2)
+        File.WriteAllText(normal, "学習者のNormal")
         GoToProject(5)
+        Assert.Equal("学習者のNormal", File.ReadAllText(Path.Combine(clsMos.GetHistoyFolderPath(), "backup", "1-06_Answer", "Normal.dotm")))
         Word.ActiveDocument.AutoHyphenation = True
         GoToProject(8)
         Word.Options.SaveInterval = 0
@@ -86,6 +91,7 @@ Partial Public Class ExamTests
         Assert.True(IsRight(16), "1-16 保存した文書の自動ハイフネーション")
         Assert.True(IsRight(21), "21")
         Assert.False(IsRight(17), "1-17 索引項目を登録していない")
+        File.Delete(normal)
     End Sub
 
     <Fact>

@@ -72,4 +72,65 @@ Public Class QuestTests
         task2.SetMark(False)
         Assert.Equal(isRight, quest.IsRight)
     End Sub
+
+    ' 試験後、プロジェクト2を採点し終えると、Normal.dotmは学習フォルダの1-06に退避した元のものに戻る
+    <Fact>
+    Public Sub NormalIsPutBackAfterGradingProject2()
+        Dim normal As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
+        Dim studyFolder As New clsMosBase.clsStudyFolder
+        studyFolder.Open()
+        Dim original As String = Path.Combine(studyFolder.Path, "1-06", "Normal.dotm")
+        Directory.CreateDirectory(Path.GetDirectoryName(original))
+        File.WriteAllText(original, "元のNormal")
+        Directory.CreateDirectory(Path.GetDirectoryName(normal))
+        File.WriteAllText(normal, "学習者のNormal")
+        Dim exam As fomExam = New fomStartMenu().ExamForm
+        Dim task As New Q1_06
+        task.Initialise(New clsWordWindow, NewQuest(1, 6, 2, "mogi1-project2.docx"), False, Path.GetTempPath())
+        exam.ExamEnd = True
+        Try
+            task.AfterProject(False)
+        Finally
+            exam.ExamEnd = False
+            studyFolder.Close()
+        End Try
+        Assert.Equal("元のNormal", File.ReadAllText(normal))
+        File.Delete(normal)
+    End Sub
+
+    ' 表の下に「（2024年9月現在）」の段落がなければ1-20は不正解
+    <Theory>
+    <InlineData("（2024年9月現在）", True)>
+    <InlineData("", False)>
+    Public Sub MarkNeedsTheDateBelowTheTable(lastParagraph As String, isRight As Boolean)
+        Dim studyFolder As New clsMosBase.clsStudyFolder
+        studyFolder.Open()
+        Dim docPath As String = Path.Combine(studyFolder.Path, "VELROVIK Food Deliveryのご案内.docx")
+        Directory.CreateDirectory(Path.GetDirectoryName(docPath))
+        File.WriteAllText(docPath, "")
+        Dim window As New clsWordWindow
+        Dim doc = window.App.Documents.Open(docPath)
+        Dim table As New Word.Table
+        table.Columns.List.AddRange({1, 2})
+        table.Rows.List.AddRange({1, 2, 3})
+        Dim cell As String = vbCr & ChrW(7)
+        table.Range.Text = "関東" & cell & "東京都（160）、埼玉県（70）、千葉県（55）、神奈川県（127）" & cell & cell & "中部" & cell & "山梨県（20）、静岡県（43）、愛知県（45）" & cell & cell &
+            "関西" & cell & "大阪府（82）、兵庫県（66）、京都府（10）、奈良県（3）" & cell & cell
+        doc.Tables.List.Add(table)
+        doc.Paragraphs.List.Add(New Word.Paragraph With {.Range = New Word.Range With {.Text = lastParagraph & vbCr}})
+        For i As Integer = 1 To 16
+            doc.Revisions.List.Add(New Word.Revision)
+        Next
+        doc.Revisions(1).Type = Word.WdRevisionType.wdRevisionInsert
+        doc.Revisions(1).Range.Text = "160"
+        doc.Revisions(2).Type = Word.WdRevisionType.wdRevisionDelete
+        doc.Revisions(2).Range.Text = "154"
+        doc.Save()
+        Dim quest = NewQuest(1, 20, 7, "mogi1-project7.docx")
+        Dim task As New Q1_20
+        task.Initialise(window, quest, False, Path.GetTempPath())
+        task.SetMark(False)
+        studyFolder.Close()
+        Assert.Equal(isRight, quest.IsRight)
+    End Sub
 End Class
