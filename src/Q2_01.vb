@@ -18,8 +18,8 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
     ''' </summary>
     ''' <param name="isTask">Task or Project</param>
     Public Overrides Sub BeforeProject(isTask As Boolean)
-        ' Any exception is swallowed, so a failed copy leaves the study folder without the
-        ' practice document and reports nothing.
+        ' Any exception is logged and ends the setup, so the study folder may be left without the
+        ' practice document.
         Try
             'Base Call
             MyBase.BeforeProject(isTask)
@@ -57,7 +57,7 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
             clsCommon.CopyFile(sourcePath, destPath)
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 
@@ -169,7 +169,7 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
                 clsCommon.DeleteFile(sourceFile, 0)
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

@@ -44,7 +44,7 @@ Public Class Q2_04 : Inherits Q2_Pj1Base
             clsCommon.CopyFile(sourcePath, destPath)
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

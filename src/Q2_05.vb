@@ -67,17 +67,17 @@ Public Class Q2_05
                             sql = reader.ReadLine
                             reader.Close()
                         End Using
+                        ' AfterClose deletes the list in the study folder, so the source is
+                        ' pointed at the same file name under the Result folder.
+                        If dataSource = Combine(path, "送付先リスト.xlsx") Then
+                            dataSource = dataSource.Replace(path, resultFolderPath)
+                        End If
                         ' The saved source is reopened only after the exam has ended and outside
                         ' review. It also needs both lines present and the file still on disk.
                         If Not String.IsNullOrEmpty(dataSource) AndAlso File.Exists(dataSource) AndAlso
                                     Not String.IsNullOrEmpty(sql) AndAlso fom.ExamEnd AndAlso
                             Not _IsReview Then
 
-                            ' AfterClose deletes the list in the study folder, so the source is
-                            ' pointed at the same file name under the Result folder.
-                            If dataSource = Combine(path, "送付先リスト.xlsx") Then
-                                dataSource = dataSource.Replace(path, resultFolderPath)
-                            End If
                             .OpenDataSource(dataSource, , , , , , , , , , , , sql)
                             _Word.App.ActiveDocument.Save()
                         End If
@@ -100,7 +100,7 @@ Public Class Q2_05
                         End Using
                         If Not String.IsNullOrEmpty(dataSourceActiveRecord) Then
                             ' The line is converted implicitly. A non-numeric value throws, and
-                            ' the outer Catch then skips the rest of the restore silently.
+                            ' the outer Catch then logs it and skips the rest of the restore.
                             .DataSource.ActiveRecord = dataSourceActiveRecord
                         End If
 
@@ -114,7 +114,7 @@ Public Class Q2_05
             End With
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub

@@ -62,16 +62,17 @@ Public Class Q2_06
                                 sr.Close()
                             End Using
 
+                            ' A workbook in the study folder is redirected to the same file name
+                            ' in the Result folder before reconnecting, and the save keeps that
+                            ' path in the document.
+                            If strDdataSourcePath = Path.Combine(studyPath, "送付先リスト.xlsx") Then
+                                strDdataSourcePath = strDdataSourcePath.Replace(studyPath, resultFolderPath)
+                            End If
                             'データソースを開いていたら
                             If (Not String.IsNullOrEmpty(strDdataSourcePath)) AndAlso File.Exists(strDdataSourcePath) AndAlso
                                 (Not String.IsNullOrEmpty(strDataSourceName)) AndAlso ExamFormWK.ExamEnd = True AndAlso Not _IsReview Then
                                 ' The source is reopened only after the exam ends and outside
-                                ' review. A workbook in the study folder is redirected to the same
-                                ' file name in the Result folder before reconnecting, and the save
-                                ' keeps that path in the document.
-                                If strDdataSourcePath = Path.Combine(studyPath, "送付先リスト.xlsx") Then
-                                    strDdataSourcePath = strDdataSourcePath.Replace(studyPath, resultFolderPath)
-                                End If
+                                ' review.
                                 'メールマージウィザードによりデータソースを接続する
                                 .OpenDataSource(strDdataSourcePath, SQLStatement:=strDataSourceName)
                                 'DBパスを置き換えてファイルを保存する

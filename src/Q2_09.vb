@@ -117,7 +117,7 @@ Public Class Q2_09
                     If frm.ExamListForm.Visible Then
                         frm.ExamListForm.Dispose()
                     End If
-                    _App.OpenFile(wordFilePath)
+                    _App.OpenFile(If(IO.File.Exists(wordCurrent), wordCurrent, wordFilePath))
 
                 Else
 
@@ -351,6 +351,13 @@ Public Class Q2_09
             If _Word.App.Documents.Count <> 0 Then
 
                 Dim doc As Word.Document = _Word.App.ActiveDocument
+                If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
+                    pjtPath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-project3.docx")
+                    expjtPath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\mogi2-project3.docx")
+                Else
+                    pjtPath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-09.docx")
+                    expjtPath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\examfile\2-09.docx")
+                End If
 
                 ' During the exam, grading also records the active file and reopens the working
                 ' document so the learner can carry on.
@@ -358,13 +365,6 @@ Public Class Q2_09
                     userfileName = doc.Name
                     writeToXML()
 
-                    If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
-                        pjtPath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-project3.docx")
-                        expjtPath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\mogi2-project3.docx")
-                    Else
-                        pjtPath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-09.docx")
-                        expjtPath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\examfile\2-09.docx")
-                    End If
                     If System.IO.File.Exists(wordCurrent) Then
                         _App.CloseFile()
 

@@ -164,14 +164,14 @@ Public Class Q2_10
 
                         If IsNothing(np.Item("w:permStart")) = False Then
                             If np.Item("w:permStart").Attributes.GetNamedItem("w:edGrp").Value = "everyone" Then
-                                If np.Item("w:r").InnerText = "東富士小学校での最後の運動会でしたが、優勝できたのでとてもいい思い出になりました。" Then
+                                If np.InnerText = "東富士小学校での最後の運動会でしたが、優勝できたのでとてもいい思い出になりました。" Then
                                     cnt += 1
                                 End If
                             End If
                         End If
 
                         If IsNothing(np.Item("w:r")) = False Then
-                            If np.Item("w:r").InnerText = "6年生のおにいさんやおねえさんにたすけてもらって、うれしかったです。ありがとう。" Then
+                            If np.InnerText = "6年生のおにいさんやおねえさんにたすけてもらって、うれしかったです。ありがとう。" Then
                                 ' The permEnd may sit inside the paragraph or be its next sibling
                                 ' in the body.
                                 If IsNothing(np.Item("w:permEnd")) = False OrElse np.NextSibling.Name = "w:permEnd" Then

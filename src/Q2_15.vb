@@ -142,7 +142,7 @@ Public Class Q2_15
             clsMos._StudyDocumentsFolderName,
             "Result")
         Dim objMain As fomExam = fomExam
-        ' Any exception skips the remaining restore steps without a log entry.
+        ' Any exception is logged and skips the remaining restore steps.
         Try
             '復習モードの場合、復習対象になっていないものはバックアップから戻さない
             If (_IsReview AndAlso fomExam.ReviewMode <> fomExam.ReviewModes.Project AndAlso _ExamQuest.QuestNo <> 15) Then
@@ -188,6 +188,7 @@ Public Class Q2_15
                 End If
             End If
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
     End Sub
     Protected Overrides Function Mark() As Boolean

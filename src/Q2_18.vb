@@ -33,7 +33,7 @@ Public Class Q2_18
                     bRtn = True
                 End If
                 If eachNode.ParentNode.ParentNode.InnerText = "Figure 1 バスケットボール" OrElse
-                eachNode.ParentNode.ParentNode.InnerText = "Figure SEQ Figure \* ARABIC 1 バスケットボール" Then
+                eachNode.ParentNode.ParentNode.InnerText = "Figure  SEQ Figure \* ARABIC 1 バスケットボール" Then
                     FG_TEX = "Figure 1 バスケットボール"
                     bRtn = True
                 End If

@@ -54,20 +54,20 @@ Public Class Q2_21
                     fs.Close()
                 End Using
 
+                ' A source pointing at the study-folder roster is redirected to the same file
+                ' name under Result, because AfterProject deletes the study-folder copy while the
+                ' exam runs.
+                If source = Path.Combine(studyFolderPath, "受講者名簿.xlsx") Then
+                    source = source.Replace(studyFolderPath, resultFolderPath)
+                End If
 
                 ' If the source file no longer exists, nothing is reconnected and no exclusions
                 ' are reapplied.
                 If String.IsNullOrEmpty(source) = False AndAlso File.Exists(source) AndAlso String.IsNullOrEmpty(query) = False Then
 
 
-                    ' Reconnects only after the exam has ended and outside review. A source
-                    ' pointing at the study-folder roster is redirected to the same file name
-                    ' under Result, because AfterProject deletes the study-folder copy while the
-                    ' exam runs.
+                    ' Reconnects only after the exam has ended and outside review.
                     If exam.ExamEnd = True AndAlso _IsReview = False Then
-                        If source = Path.Combine(studyFolderPath, "受講者名簿.xlsx") Then
-                            source = source.Replace(studyFolderPath, resultFolderPath)
-                        End If
                         'データソース接続
                         mailmerge.OpenDataSource(source, SQLStatement:=query)
                         doc.Save()
@@ -121,7 +121,7 @@ Public Class Q2_21
                 doc.Bibliography.BibliographyStyle = "APA"
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub

@@ -48,7 +48,7 @@ Public Class Q2_25
                 ' The section break sits in the previous paragraph's properties, so that section
                 ' must have no line numbering.
                 If x.InnerText = "知的財産権" Then
-                    If Not (IsNothing(x.PreviousSibling("w:pPr")("w:sectPr")("w:lnNumType"))) Then
+                    If Not (IsNothing(x.PreviousSibling?("w:pPr")?("w:sectPr")?("w:lnNumType"))) Then
                         clsRst.AddResult(False)
                     Else
                         clsRst.AddResult(True)
@@ -75,8 +75,8 @@ Public Class Q2_25
             doc.UndoClear()
 
         Catch ex As Exception
-            ' The exception is only logged; results already added still decide the answer.
             logger.Warn("QE03")
+            clsRst.AddResult(False)
         End Try
 
         logger.Info("QE02")

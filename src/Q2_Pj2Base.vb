@@ -80,15 +80,15 @@ Public Class Q2_Pj2Base
                         strDestFolderPath = IO.Path.Combine(strBaseHistoryFolderPath, "2-06_files")
                     End If
                 End If
-                ' CopyDirectory copies each subfolder's contents, not the folder itself, into the
-                ' study folder root; a failed folder copy is ignored.
+                ' Each subfolder is restored as a same-named subfolder, overwriting; a failed folder
+                ' copy is ignored.
                 If IO.Directory.Exists(strDestFolderPath) Then
                     For Each sfilepath In IO.Directory.GetFiles(strDestFolderPath)
                         clsCommon.CopyFile(sfilepath, IO.Path.Combine(strBaseHistoryFolderPath, IO.Path.GetFileName(sfilepath)))
                     Next
                     For Each sfolderpath In IO.Directory.GetDirectories(strDestFolderPath)
                         Try
-                            My.Computer.FileSystem.CopyDirectory(sfolderpath, strBaseHistoryFolderPath)
+                            My.Computer.FileSystem.CopyDirectory(sfolderpath, IO.Path.Combine(strBaseHistoryFolderPath, IO.Path.GetFileName(sfolderpath)), True)
                         Catch ex As Exception
 
                         End Try
@@ -100,7 +100,7 @@ Public Class Q2_Pj2Base
                     Next
                     For Each sfolderpath In IO.Directory.GetDirectories(strResultFolderPath)
                         Try
-                            My.Computer.FileSystem.CopyDirectory(sfolderpath, strBaseResultFolderPath)
+                            My.Computer.FileSystem.CopyDirectory(sfolderpath, IO.Path.Combine(strBaseResultFolderPath, IO.Path.GetFileName(sfolderpath)), True)
                         Catch ex As Exception
 
                         End Try

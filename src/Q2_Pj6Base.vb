@@ -113,9 +113,9 @@ Public Class Q2_Pj6Base
                 End If
 
 
-                ' Restoring from the document copy needs both copies present. The answer copy
-                ' applied below runs last and decides the final template.
-                If System.IO.File.Exists(System.IO.Path.Combine(document_dir_17, "Normal.dotm")) AndAlso System.IO.File.Exists(System.IO.Path.Combine(answer_dir_17, "Normal.dotm")) Then
+                ' The document copy is restored when no answer copy is saved; otherwise the answer
+                ' copy applied below decides the final template.
+                If System.IO.File.Exists(System.IO.Path.Combine(document_dir_17, "Normal.dotm")) AndAlso Not System.IO.File.Exists(System.IO.Path.Combine(answer_dir_17, "Normal.dotm")) Then
                     clsCommon.CopyFile(System.IO.Path.Combine(document_dir_17, "Normal.dotm"), normal_path)
                 Else
                     ' The live template is captured into the 2-17 folder only while the answer

@@ -1,5 +1,6 @@
 Public Class Q2_Pj8Base
     Inherits clsWordQuest
+    Private logger As log4net.ILog = log4net.LogManager.GetLogger("LQ2Pj8")
 
     Public Sub New()
 
@@ -114,7 +115,7 @@ Public Class Q2_Pj8Base
                 For Each dirname As String In aryDir
                     Try
                         '再帰的にフォルダーコピー
-                        My.Computer.FileSystem.CopyDirectory(dirname, desktop_path)
+                        My.Computer.FileSystem.CopyDirectory(dirname, System.IO.Path.Combine(desktop_path, System.IO.Path.GetFileName(dirname)), True)
                     Catch ex As Exception
 
                     End Try
@@ -134,7 +135,7 @@ Public Class Q2_Pj8Base
                 For Each dirname As String In aryDir
                     Try
                         '再帰的にフォルダーコピー
-                        My.Computer.FileSystem.CopyDirectory(dirname, result_path)
+                        My.Computer.FileSystem.CopyDirectory(dirname, System.IO.Path.Combine(result_path, System.IO.Path.GetFileName(dirname)), True)
                     Catch ex As Exception
 
                     End Try
@@ -144,7 +145,7 @@ Public Class Q2_Pj8Base
 
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub
