@@ -54,10 +54,10 @@ Public Class Q2_21
                     fs.Close()
                 End Using
 
-                ' A source pointing at the study-folder roster is redirected to the same file
-                ' name under Result, because AfterProject deletes the study-folder copy while the
-                ' exam runs.
-                If source = Path.Combine(studyFolderPath, "受講者名簿.xlsx") Then
+                ' After the exam ends, outside review, a source pointing at the study-folder roster
+                ' is redirected to the same file name under Result, because AfterProject deletes
+                ' the study-folder copy while the exam runs.
+                If exam.ExamEnd = True AndAlso _IsReview = False AndAlso source = Path.Combine(studyFolderPath, "受講者名簿.xlsx") Then
                     source = source.Replace(studyFolderPath, resultFolderPath)
                 End If
 
