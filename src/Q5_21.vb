@@ -35,7 +35,7 @@ Public Class Q5_21
                 ret.AddResult(.Field("SourceType") = "Book")
                 ' The author's last name is read through the nested NameList path and compared as
                 ' a whole string.
-                ret.AddResult(.Field("Author/b:Author/b:NameList/b:Person/b:Last") = "山下六郎")
+                ret.AddResult(.Field("Author/b:Author/b:NameList/b:Person/b:Last") = "奥村六郎")
                 ret.AddResult(.Field("Publisher") = "奥村書房")
             End With
 

@@ -258,7 +258,7 @@ Public Class Q5_25
                     Dim olHyperlink As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
                     For Each oH As Xml.XmlNode In olHyperlink
                         If Not oH.Item("w:instrText") Is Nothing AndAlso oH.Item("w:instrText").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名"" ") Then
+                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
                                 intMergeFile = 1
                             End If
                         End If
@@ -278,7 +278,7 @@ Public Class Q5_25
                     Dim olHyperlink As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
                     For Each oH As Xml.XmlNode In olHyperlink
                         If Not oH.Item("w:instrText") Is Nothing AndAlso oH.Item("w:instrText").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名"" ") Then
+                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
                                 intMergeFile = 1
                             End If
                         End If

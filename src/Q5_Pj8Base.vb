@@ -64,7 +64,7 @@ Public Class Q5_Pj8Base
             'モニター会員.xlsx
             '   *残りは削除されてる問題
             '      - PC上の"OFFICE操作前"　{デスクトップ}\MOS ExamFiles\モニター会員.xlsx
-            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 14) Then
+            If (Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse Me._ExamQuest.QuestNo = 25) Then
                 ' Not ended: the source is the history backup. Ended, not in review: the source is
                 ' the desktop copy, and the Result output is also restored. Ended, in review: the
                 ' desktop copy only.
@@ -83,23 +83,23 @@ Public Class Q5_Pj8Base
                     Next
                     For Each d As String In Directory.GetDirectories(AnswerDestPath)
                         Try
-                            ' CopyDirectory merges the subfolder's contents straight into the
-                            ' study folder and raises when a file already exists. The error is
-                            ' caught for each folder, so the other folders are still tried.
-                            My.Computer.FileSystem.CopyDirectory(d, sourcePath)
+                            ' Each subfolder is restored as a same-named subfolder of the study
+                            ' folder, overwriting existing files. The error is caught for each
+                            ' folder, so the other folders are still tried.
+                            My.Computer.FileSystem.CopyDirectory(d, IO.Path.Combine(sourcePath, IO.Path.GetFileName(d)), True)
                         Catch ex As Exception
                         End Try
                     Next
                 End If
                 If IO.Directory.Exists(AnswerOutputPath) Then
                     For Each f As String In IO.Directory.GetFiles(AnswerOutputPath)
-                        ' Same pattern as above: files overwrite, and subfolder contents are
-                        ' merged into Result with per-folder errors swallowed.
+                        ' Same pattern as above: files overwrite, and subfolders are restored
+                        ' as same-named subfolders of Result with per-folder errors swallowed.
                         IO.File.Copy(f, IO.Path.Combine(ResultPath, IO.Path.GetFileName(f)), True)
                     Next
                     For Each d As String In Directory.GetDirectories(AnswerOutputPath)
                         Try
-                            My.Computer.FileSystem.CopyDirectory(d, ResultPath)
+                            My.Computer.FileSystem.CopyDirectory(d, IO.Path.Combine(ResultPath, IO.Path.GetFileName(d)), True)
                         Catch ex As Exception
                         End Try
                     Next

@@ -149,12 +149,23 @@ Partial Public Class ExamTests
         GoToProject(5)
         SaveDocument("word/document.xml", Body("<w:p>" & Field(" AUTHOR  \* Lower  \* MERGEFORMAT ", "kanto union") & "</w:p>" &
             "<w:p><w:r><w:t xml:space=""preserve"">乾杯は </w:t></w:r><w:r><w:rPr><w:lang w:val=""it-IT""/></w:rPr><w:t>vino rosso</w:t></w:r></w:p>"))
+        GoToProject(7)
+        Dim book As New Microsoft.Office.Interop.Word.Source
+        book.Field("Year") = "2021" : book.Field("Title") = "事例で学ぶファシリティーマネジメント" : book.Field("SourceType") = "Book"
+        book.Field("Author/b:Author/b:NameList/b:Person/b:Last") = "奥村六郎" : book.Field("Publisher") = "奥村書房"
+        Word.ActiveDocument.Bibliography.Sources.List.Add(book)
         GoToProject(8)
+        Dim workbook As String = Path.Combine(Path.GetDirectoryName(Word.ActiveDocument.FullName), "モニター会員.xlsx")
+        File.WriteAllText(workbook, "学習者が編集した宛先")
         Dim greeting As String = "<w:p>" & Field(" MERGEFIELD 氏名 ", "«氏名»") & "<w:r><w:t xml:space=""preserve""> 様</w:t></w:r></w:p>"
-        SaveDocument("word/document.xml", Body(greeting & greeting))
+        SaveDocument("word/document.xml", Body(greeting & greeting.Replace("氏名 ", """氏名"" ")))
         Exam.EndExam()
         Assert.True(IsRight(14), "5-14 vino rossoをイタリア語に")
-        Assert.True(IsRight(25), "5-25 差し込みフィールド氏名と様")
+        Assert.True(IsRight(21), "5-21 問題文の著者で参考文献を追加")
+        Assert.True(IsRight(25), "5-25 差し込みフィールド氏名と様 (引用符付きも)")
         Assert.False(IsRight(12), "5-12 AUTHORを小文字で挿入")
+        ' 5-25だけを復習すると、学習者の編集した宛先のブックが戻る
+        Exam.StartReview(Exam.Exam.Quests.Find(Function(q) q.QuestNo = 25), True)
+        Assert.Equal("学習者が編集した宛先", File.ReadAllText(workbook))
     End Sub
 End Class
