@@ -249,12 +249,12 @@ Public Class Q5_01
                 End If
             End With
 
-            ' The base runs only after all cleanup succeeds. Any exception above skips it
-            ' silently.
+            ' The base runs only after all cleanup succeeds. Any exception above is logged and
+            ' skips it.
             MyBase.AfterProject(isTask)
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 
@@ -422,7 +422,7 @@ Public Class Q5_02
                 MyBase.AfterProject(isTask)
             End With
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

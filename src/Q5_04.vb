@@ -101,7 +101,7 @@ Public Class Q5_04
                     End If
             End Select
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub
@@ -232,10 +232,11 @@ Public Class Q5_04
                         End If
                     End If
             End Select
-            ' Reached only if nothing above throws. An exception anywhere earlier is swallowed and
+            ' Reached only if nothing above throws. An exception anywhere earlier is logged and
             ' also skips this base step.
             MyBase.AfterProject(isTask)
         Catch ex As Exception
+            logger.Error(ex.ToString)
         End Try
 
     End Sub

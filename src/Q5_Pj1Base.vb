@@ -6,6 +6,7 @@ Imports Microsoft.Office.Interop.Word
 ''' </summary>
 Public Class Q5_Pj1Base
     Inherits clsWordQuest
+    Private logger As log4net.ILog = log4net.LogManager.GetLogger("LQ5P1")
     Private path As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
     Private strHistoryFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
     Private resoucesPath As String = clsMosBase.GetResourcesFolderPath(5)
@@ -151,10 +152,9 @@ Public Class Q5_Pj1Base
                     For Each sfolder As String In IO.Directory.GetDirectories(strDataChartFolder)
                         Try
 
-                            ' Copies the subfolder's contents into path itself, not into a
-                            ' subfolder of the same name. Without overwrite this throws when a
-                            ' file exists, and that error is ignored.
-                            My.Computer.FileSystem.CopyDirectory(sfolder, path)
+                            ' Restores the subfolder as a same-named subfolder of path,
+                            ' overwriting existing files.
+                            My.Computer.FileSystem.CopyDirectory(sfolder, IO.Path.Combine(path, IO.Path.GetFileName(sfolder)), True)
 
                         Catch ex As Exception
 
@@ -170,7 +170,7 @@ Public Class Q5_Pj1Base
 
                     For Each sfolder As String In IO.Directory.GetDirectories(strResultChartFolder)
                         Try
-                            My.Computer.FileSystem.CopyDirectory(sfolder, resultFolderPath)
+                            My.Computer.FileSystem.CopyDirectory(sfolder, IO.Path.Combine(resultFolderPath, IO.Path.GetFileName(sfolder)), True)
 
                         Catch ex As Exception
 
@@ -180,7 +180,7 @@ Public Class Q5_Pj1Base
                 End If
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
 
     End Sub

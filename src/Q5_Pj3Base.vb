@@ -1,9 +1,10 @@
 ''' <summary>
 ''' Prepares project 3's documents in the study folder. Each override swallows exceptions from the
-''' base class.
+''' base class; BeforeOpen logs them.
 ''' </summary>
 Public Class Q5_Pj3Base
     Inherits clsWordQuest
+    Private logger As log4net.ILog = log4net.LogManager.GetLogger("LQ5P3")
 
     Public Overrides Sub BeforeOpen(Optional isRestore As Boolean = False)
         Try
@@ -35,7 +36,7 @@ Public Class Q5_Pj3Base
             End If
 
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 

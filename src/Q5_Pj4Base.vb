@@ -8,13 +8,14 @@ Imports log4net
 ''' </summary>
 Public Class Q5_Pj4Base
     Inherits clsWordQuest
+    Private logger As ILog = LogManager.GetLogger("LQ5P4")
 
 #Region "開く 前処理"
     ''' <summary>
     ''' 開く 前処理
     ''' </summary>
     Public Overrides Sub BeforeOpen(Optional ByVal isRestore As Boolean = False)
-        ' Any exception ends the method silently, so a failure in one task's block skips the
+        ' Any exception is logged and ends the method, so a failure in one task's block skips the
         ' restores for all tasks after it.
         Try
             MyBase.BeforeOpen(isRestore)
@@ -122,7 +123,7 @@ Public Class Q5_Pj4Base
                 End If
             End If
         Catch ex As Exception
-
+            logger.Error(ex.ToString)
         End Try
     End Sub
 #End Region
