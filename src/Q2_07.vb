@@ -12,8 +12,8 @@ Public Class Q2_07
     ''' <returns></returns>
     ''' <remarks></remarks>
     Protected Overrides Function Mark() As Boolean
-        ' Passes when the first non-blank paragraph containing ■ブ has keepNext as the second child
-        ' of its paragraph properties.
+        ' Passes when the first non-blank paragraph containing ■ブ has keepNext among its paragraph
+        ' properties.
         Dim res As New clsResult
 
         logger.Info("QE01")
@@ -42,10 +42,8 @@ Public Class Q2_07
 
                         Dim nPr As Xml.XmlNode = xd.SelectSingleNode("//w:p/w:pPr", xnm)
 
-                        ' WordprocessingML places pStyle before keepNext, so index 1 matches a
-                        ' styled paragraph. A missing pPr or too few children raises an exception,
-                        ' which records a failure.
-                        res.AddResult(nPr.ChildNodes(1).Name = "w:keepNext")
+                        ' A missing pPr raises an exception, which records a failure.
+                        res.AddResult(Not IsNothing(nPr("w:keepNext")))
                     Else
                         res.AddResult(False)
                     End If

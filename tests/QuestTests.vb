@@ -198,21 +198,23 @@ End Sub")
         End Using
     End Sub
 
-    ' 改ページ位置の設定は段落書式のどの位置にあっても正解 (段落スタイルなし、次の段落と分離しない設定あり)
+    ' 改ページ位置 (3-03) と次の段落と分離しない (2-07) の設定は段落書式のどの位置にあっても正解 (段落スタイルなし、ほかの設定あり)
     <Theory>
-    <InlineData("<w:pageBreakBefore/>")>
-    <InlineData("<w:pStyle w:val=""a3""/><w:keepNext/><w:pageBreakBefore/>")>
-    Public Sub MarkFindsPageBreakBeforeAmongParagraphProperties(pPr As String)
+    <InlineData(3, 3, 1, "ドゥラメンテ元住吉", "<w:pageBreakBefore/>")>
+    <InlineData(3, 3, 1, "ドゥラメンテ元住吉", "<w:pStyle w:val=""a3""/><w:keepNext/><w:pageBreakBefore/>")>
+    <InlineData(2, 7, 2, "■ブランド", "<w:keepNext/>")>
+    Public Sub MarkFindsTheSettingAmongParagraphProperties(examNo As Short, questNo As Short, projectNo As Short, text As String, pPr As String)
         Dim window As New clsWordWindow
         Dim para As New Word.Paragraph
-        para.Range.Text = "ドゥラメンテ元住吉" & vbCr
+        para.Range.Text = text & vbCr
         para.Range.WordOpenXML = "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p><w:pPr>" & pPr & "</w:pPr></w:p></w:body></w:document>"
         window.App.Documents.Add().Paragraphs.List.Add(para)
-        Dim quest = NewQuest(3, 3, 1, "mogi3-project1.docx")
-        Dim task As New Q3_03
+        Dim quest = NewQuest(examNo, questNo, projectNo, "mogi" & examNo & "-project" & projectNo & ".docx")
+        Dim task As clsWordQuest = Activator.CreateInstance(GetType(clsWordQuest).Assembly.GetType(String.Format("MOS365.Q{0}_{1:00}", examNo, questNo)))
         task.Initialise(window, quest, False, Path.GetTempPath())
         task.SetMark(False)
         Assert.True(quest.IsRight)
+    End Sub
 
     ' 試験後、プロジェクト2を採点し終えると、Normal.dotmは学習フォルダの1-06に退避した元のものに戻る
     <Fact>
