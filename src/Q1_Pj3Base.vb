@@ -118,10 +118,9 @@ Public Class Q1_Pj3Base	'Study
 						System.IO.File.Copy(targetFilePath, Io.Path.Combine(studyFolderPath, Io.Path.GetFileName(targetFilePath)), True)
 					Next
 					For Each targetChildFolderPath As String In System.IO.Directory.GetDirectories(backupExamFilesFolderPath)
-						' CopyDirectory copies the subfolder's contents into the study folder
-						' without overwriting. A clash or other error is ignored, and the next
-						' subfolder is still tried.
-						Try : My.Computer.FileSystem.CopyDirectory(targetChildFolderPath, studyFolderPath) : Catch ex As System.Exception : End Try
+						' Each subfolder is restored as a same-named subfolder of the study folder,
+						' overwriting. An error is ignored, and the next subfolder is still tried.
+						Try : My.Computer.FileSystem.CopyDirectory(targetChildFolderPath, Io.Path.Combine(studyFolderPath, Io.Path.GetFileName(targetChildFolderPath)), True) : Catch ex As System.Exception : End Try
 					Next
 				End If
 
@@ -130,7 +129,7 @@ Public Class Q1_Pj3Base	'Study
 						System.IO.File.Copy(targetFilePath, Io.Path.Combine(resultStudyFolderPath, Io.Path.GetFileName(targetFilePath)), True)
 					Next
 					For Each targetChildFolderPath As String In System.IO.Directory.GetDirectories(backupExamFilesAnswerFolderPath)
-						Try : My.Computer.FileSystem.CopyDirectory(targetChildFolderPath, resultStudyFolderPath) : Catch ex As System.Exception : End Try
+						Try : My.Computer.FileSystem.CopyDirectory(targetChildFolderPath, Io.Path.Combine(resultStudyFolderPath, Io.Path.GetFileName(targetChildFolderPath)), True) : Catch ex As System.Exception : End Try
 					Next
 				End If
 			End If

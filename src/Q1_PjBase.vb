@@ -58,11 +58,10 @@ Public Class Q1_Pj6Base
 					Next
 					For Each dirName In Directory.GetDirectories(_QuestPjFolder)
 						Try
-							' CopyDirectory puts the contents of each subfolder directly into
-							' the study folder root, not under a subfolder of the same name. A
-							' failure in one subfolder is caught so the remaining subfolders
-							' are still copied.
-							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderPath, True)
+							' Each subfolder is restored as a same-named subfolder of the study
+							' folder, overwriting. A failure in one subfolder is caught so the
+							' remaining subfolders are still copied.
+							My.Computer.FileSystem.CopyDirectory(dirName, IO.Path.Combine(_ResultFolderPath, IO.Path.GetFileName(dirName)), True)
 						Catch ex As Exception
 
 						End Try
@@ -75,7 +74,7 @@ Public Class Q1_Pj6Base
 					Next
 					For Each dirName In Directory.GetDirectories(_ResultQuestPjFolder)
 						Try
-							My.Computer.FileSystem.CopyDirectory(dirName, _ResultFolderResult, True)
+							My.Computer.FileSystem.CopyDirectory(dirName, IO.Path.Combine(_ResultFolderResult, IO.Path.GetFileName(dirName)), True)
 						Catch ex As Exception
 
 						End Try

@@ -143,10 +143,10 @@ Public Class Q4_Pj2Base
                     Dim throughFolders = Directory.GetDirectories(throughFolder)
                     For Each fd In throughFolders
                         Try
-                            ' CopyDirectory merges each subfolder's contents into the study
-                            ' folder without overwriting. Existing files make it throw, and
-                            ' the error is caught per subfolder so the others still copy.
-                            My.Computer.FileSystem.CopyDirectory(fd, studyPath)
+                            ' Each subfolder is restored as a same-named subfolder of the
+                            ' study folder, overwriting. An error is caught per subfolder so
+                            ' the others still copy.
+                            My.Computer.FileSystem.CopyDirectory(fd, Path.Combine(studyPath, Path.GetFileName(fd)), True)
                         Catch ex As Exception
                         End Try
                     Next
@@ -161,7 +161,7 @@ Public Class Q4_Pj2Base
                     Dim throughFolders = Directory.GetDirectories(throughFiles)
                     For Each fd In throughFolders
                         Try
-                            My.Computer.FileSystem.CopyDirectory(fd, resultFilePath)
+                            My.Computer.FileSystem.CopyDirectory(fd, Path.Combine(resultFilePath, Path.GetFileName(fd)), True)
                         Catch ex As Exception
                         End Try
                     Next
