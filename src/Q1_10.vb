@@ -52,15 +52,16 @@ Public Class Q1_10
                     dataId = sr.ReadLine()
                     sr.Close()
                 End Using
+                ' AfterProject deletes the study-folder roster and copies a fresh one to Result,
+                ' so after the exam, outside review, that path is redirected to the Result copy
+                ' before its existence is checked.
+                If exam.ExamEnd AndAlso Not _IsReview AndAlso dataFile = System.IO.Path.Combine(path, "1年1組名簿.xlsx") Then
+                    dataFile = dataFile.Replace(path, resultFolderPath)
+                End If
                 ' Nothing is reattached when either line is empty or the data file is gone.
                 If (Not String.IsNullOrEmpty(dataFile) AndAlso File.Exists(dataFile) AndAlso Not String.IsNullOrEmpty(dataId)) Then
                     ' The merge is restored only after the exam ends and outside review.
                     If exam.ExamEnd AndAlso Not _IsReview Then
-                        ' AfterProject deletes the study-folder roster and copies a fresh one to
-                        ' Result, so that path is redirected to the Result copy.
-                        If dataFile = System.IO.Path.Combine(path, "1年1組名簿.xlsx") Then
-                            dataFile = dataFile.Replace(path, resultFolderPath)
-                        End If
                         ' The 13th argument is SQLStatement, so the saved QueryString re-selects
                         ' the same records.
                         mail.OpenDataSource(dataFile, , , , , , , , , , , , dataId)

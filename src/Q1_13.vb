@@ -47,18 +47,19 @@ Public Class Q1_13
                         strQuery = sr.ReadLine
                         sr.Close()
                     End Using
+                    Dim dataStudentPath1 As String = IO.Path.Combine(path, "1年1組名簿.xlsx")
+                    ' After the exam, outside review, the study-folder student list is swapped for
+                    ' the copy under Result before its existence is checked, so the merge points at
+                    ' the graded copy.
+                    If fom.ExamEnd And Not _IsReview AndAlso dataSource = dataStudentPath1 Then
+                        dataSource = dataSource.Replace(path, resultFolderPath)
+                    End If
                     ' Nothing is reattached when either line is empty or the recorded data source
                     ' file no longer exists.
                     If Not String.IsNullOrEmpty(dataSource) AndAlso IO.File.Exists(dataSource) AndAlso Not String.IsNullOrEmpty(strQuery) Then
                         ' The data source is reattached only after the exam ends and outside
                         ' review mode.
                         If fom.ExamEnd And Not _IsReview Then
-                            Dim dataStudentPath1 As String = IO.Path.Combine(path, "1年1組名簿.xlsx")
-                            ' The study-folder student list is swapped for the copy under Result,
-                            ' so the merge points at the graded copy.
-                            If dataSource = dataStudentPath1 Then
-                                dataSource = dataSource.Replace(path, resultFolderPath)
-                            End If
 
                             ' The query goes in as the 13th positional argument, the SQL statement
                             ' of OpenDataSource.

@@ -38,21 +38,17 @@ Public Class Q1_19
                 sr.Close()
             End Using
 
+            'after the exam, open the db file in the result folder
+            ' Only the exact study-folder .mdb path is redirected to the Result folder, before its
+            ' existence is checked. Any other path is opened as stored.
+            If staffList.ExamEnd = True AndAlso _IsReview = False AndAlso access = System.IO.Path.Combine(studyPath, "同窓会名簿.mdb") Then
+                access = access.Replace(studyPath, resultFolderPath)
+            End If
             If String.IsNullOrEmpty(access) = False Then
                 If IO.File.Exists(access) Then
                     If String.IsNullOrEmpty(queryDefName) = False Then
 
                         Dim mm As MailMerge = _Word.App.ActiveDocument.MailMerge
-
-                        'after the exam, open the db file in the result folder
-                        If staffList.ExamEnd = True AndAlso _IsReview = False Then
-
-                            ' Only the exact study-folder .mdb path is redirected to the Result
-                            ' folder. Any other path is opened as stored.
-                            If access = System.IO.Path.Combine(studyPath, "同窓会名簿.mdb") Then
-                                access = access.Replace(studyPath, resultFolderPath)
-                            End If
-                        End If
 
                         'open db file
                         mm.OpenDataSource(access, , , , , , , , , , , , queryDefName)

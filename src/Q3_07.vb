@@ -49,16 +49,17 @@ Public Class Q3_07
                 sorceDataQuery = sr.ReadLine()
                 sr.Close()
             End Using
+            ' After the exam, outside review, the study-folder roster is swapped for its
+            ' Result-folder copy before its existence is checked; that is the path AfterProject and
+            ' the grading compare against after the exam.
+            If exam.ExamEnd = True AndAlso _IsReview = False AndAlso sorceDataFilePath = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
+                sorceDataFilePath = sorceDataFilePath.Replace(path, resultFolderPath)
+            End If
             ' An empty path, a file that no longer exists or an empty query leaves the document
             ' with no source attached.
             If String.IsNullOrEmpty(sorceDataFilePath) = False AndAlso System.IO.File.Exists(sorceDataFilePath) = True Then
                 If String.IsNullOrEmpty(sorceDataQuery) = False Then
                     If exam.ExamEnd = True AndAlso _IsReview = False Then
-                        ' The study-folder roster is swapped for its Result-folder copy, which is
-                        ' the path AfterProject and the grading compare against after the exam.
-                        If sorceDataFilePath = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
-                            sorceDataFilePath = sorceDataFilePath.Replace(path, resultFolderPath)
-                        End If
                         ' Word appends SQLStatement1 to SQLStatement, which is left empty here, so
                         ' the saved query is used whole.
                         mail.OpenDataSource(sorceDataFilePath, SQLStatement1:=sorceDataQuery)

@@ -66,15 +66,16 @@ Public Class Q5_01
                         sr.Close()
                     End Using
                     If Not String.IsNullOrEmpty(ds) Then
+                        ' At exam end the working copy of 顧客名簿.xlsx has already been moved to
+                        ' the backup folder. A source that points at the working folder is
+                        ' therefore redirected to the same name under Result before its existence
+                        ' is checked.
+                        If .ExamEnd AndAlso Not _IsReview AndAlso ds = System.IO.Path.Combine(Me.path, "顧客名簿.xlsx") Then
+                            ds = ds.Replace(Me.path, resultFolderPath)
+                        End If
                         '   D1.xlsxが存在する時
                         If System.IO.File.Exists(ds) AndAlso Not String.IsNullOrEmpty(ConName) Then
                             Dim mm As Word.MailMerge = _Word.App.ActiveDocument.MailMerge
-                            ' At exam end the working copy of 顧客名簿.xlsx has already been moved to
-                            ' the backup folder. A source that points at the working folder is
-                            ' therefore redirected to the same name under Result.
-                            If .ExamEnd AndAlso Not _IsReview AndAlso ds = System.IO.Path.Combine(Me.path, "顧客名簿.xlsx") Then
-                                ds = ds.Replace(Me.path, resultFolderPath)
-                            End If
                             ' The saved query string is passed as SQLStatement so the same sheet
                             ' or range is selected again.
                             mm.OpenDataSource(ds, SQLStatement:=ConName)

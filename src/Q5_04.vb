@@ -53,6 +53,14 @@ Public Class Q5_04
                             Dim Query As String = sr.ReadLine()
                             sr.Close()
 
+                            '採点時
+                            ' While grading, the study-folder workbook is redirected to its copy
+                            ' in Result before its existence is checked, so <study
+                            ' folder>\顧客名簿.xlsx becomes <Result>\顧客名簿.xlsx. Any other
+                            ' recorded path is used unchanged.
+                            If mainForm.ExamEnd AndAlso Not _IsReview AndAlso dataSourceFilePath = IO.Path.Combine(path, "顧客名簿.xlsx") Then
+                                dataSourceFilePath = dataSourceFilePath.Replace(path, resultFolderPath)
+                            End If
                             ' The source is reattached only when the path and query are both
                             ' non-empty and the file still exists. Otherwise the document is left
                             ' as opened.
@@ -62,17 +70,6 @@ Public Class Q5_04
                                 Not String.IsNullOrEmpty(Query) _
                             Then
                                 With _Word.App.ActiveDocument.MailMerge
-
-                                    If mainForm.ExamEnd AndAlso Not _IsReview Then
-                                        '採点時
-                                        If dataSourceFilePath = IO.Path.Combine(path, "顧客名簿.xlsx") Then
-                                            ' While grading, the study-folder workbook is
-                                            ' redirected to its copy in Result, so <study
-                                            ' folder>\顧客名簿.xlsx becomes <Result>\顧客名簿.xlsx. Any
-                                            ' other recorded path is used unchanged.
-                                            dataSourceFilePath = dataSourceFilePath.Replace(path, resultFolderPath)
-                                        End If
-                                    End If
 
                                     ' Passing the recorded query as SQLStatement restores it along
                                     ' with the source. Missing.Value leaves every other option at

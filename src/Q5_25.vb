@@ -40,6 +40,12 @@ Public Class Q5_25
                     strQs = sr.ReadLine()
                     sr.Close()
                 End Using
+                ' After the exam has ended, outside review mode, the workbook in the study folder is
+                ' redirected to the copy of the same name under Result before its existence is
+                ' checked. For example, …\<study folder>\モニター会員.xlsx becomes …\Result\モニター会員.xlsx.
+                If objEx.ExamEnd AndAlso Not _IsReview AndAlso strDs = IO.Path.Combine(path, "モニター会員.xlsx") Then
+                    strDs = strDs.Replace(path, resultFolderPath)
+                End If
                 If Not String.IsNullOrEmpty(strDs) AndAlso IO.File.Exists(strDs) Then
 
                     If Not String.IsNullOrEmpty(strQs) Then
@@ -47,13 +53,6 @@ Public Class Q5_25
                         ' The data source is reattached only after the exam has ended and outside
                         ' review mode.
                         If objEx.ExamEnd AndAlso Not _IsReview Then
-
-                            ' The workbook in the study folder is redirected to the copy of the
-                            ' same name under Result. For example, …\<study folder>\モニター会員.xlsx
-                            ' becomes …\Result\モニター会員.xlsx.
-                            If strDs = IO.Path.Combine(path, "モニター会員.xlsx") Then
-                                strDs = strDs.Replace(path, resultFolderPath)
-                            End If
 
                             oMerge.OpenDataSource(strDs, SQLStatement:=strQs)
 
