@@ -144,9 +144,9 @@ Public Class Q2_10
                     If dp Is Nothing Then
                         tp = True
                     Else
-                        ' An enforcement value of "0" means a protection element exists but is not
-                        ' enforced.
-                        If dp.Attributes("w:enforcement").Value = "0" Then
+                        ' An enforcement value that is absent or "0", "false" or "off" means a
+                        ' protection element exists but is not enforced.
+                        If dp.Attributes("w:enforcement") Is Nothing OrElse {"0", "false", "off"}.Contains(dp.Attributes("w:enforcement").Value) Then
                             tp = True
                         End If
                     End If
