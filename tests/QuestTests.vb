@@ -248,9 +248,11 @@ End Sub")
     Public Sub MarkNeedsTheDateBelowTheTable(lastParagraph As String, isRight As Boolean)
         Dim studyFolder As New clsMosBase.clsStudyFolder
         studyFolder.Open()
-        Dim docPath As String = Path.Combine(studyFolder.Path, "VELROVIK Food Deliveryのご案内.docx")
+        ' 1-20で比較した結果の文書 (試験データにある名前)
+        Dim comparedPath As String = Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "1", "examfile", "1-20"))(0)
+        Dim docPath As String = Path.Combine(studyFolder.Path, Path.GetFileName(comparedPath))
         Directory.CreateDirectory(Path.GetDirectoryName(docPath))
-        File.WriteAllText(docPath, "")
+        File.Copy(comparedPath, docPath, True)
         Dim window As New clsWordWindow
         Dim doc = window.App.Documents.Open(docPath)
         Dim table As New Word.Table
