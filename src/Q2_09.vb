@@ -117,7 +117,7 @@ Public Class Q2_09
                     If frm.ExamListForm.Visible Then
                         frm.ExamListForm.Dispose()
                     End If
-                    _App.OpenFile(If(IO.File.Exists(wordCurrent), wordCurrent, wordFilePath))
+                    _App.OpenFile(If(hasxml, wordFilePath, wordCurrent))
 
                 Else
 
