@@ -79,9 +79,8 @@ Public Class QuestTests
         Dim window As New clsWordWindow
         Dim doc As Word.Document = window.App.Documents.Add()
         Dim studyPath As String = Path.Combine(Path.GetTempPath(), "mogi4-02")
-        Directory.CreateDirectory(Path.Combine(studyPath, "__" & doc.Name, "word"))
-        File.WriteAllText(Path.Combine(studyPath, "__" & doc.Name, "word", "vbaData.xml"), "<?xml version=""1.0""?><wne:vbaSuppData xmlns:wne=""http://schemas.microsoft.com/office/word/2006/wordml"">" &
-                          "<wne:mcds><wne:mcd wne:macroName=""PROJECT.NEWMACROS.文字書式設定""/></wne:mcds></wne:vbaSuppData>")
+        SaveUnpacked(studyPath, doc, "vbaData.xml", "<?xml version=""1.0""?><wne:vbaSuppData xmlns:wne=""http://schemas.microsoft.com/office/word/2006/wordml"">" &
+                     "<wne:mcds><wne:mcd wne:macroName=""PROJECT.NEWMACROS.文字書式設定""/></wne:mcds></wne:vbaSuppData>")
         For Each text As String In {"カレーベースの作り方", "あいびき肉　200g"}
             doc.Paragraphs.List.Add(New Word.Paragraph With {.Range = New Word.Range With {.Text = text}})
         Next
@@ -207,7 +206,7 @@ End Sub")
         Dim window As New clsWordWindow
         Dim para As New Word.Paragraph
         para.Range.Text = text & vbCr
-        para.Range.WordOpenXML = "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p><w:pPr>" & pPr & "</w:pPr></w:p></w:body></w:document>"
+        para.Range.WordOpenXML = "<w:document " & W & "><w:body><w:p><w:pPr>" & pPr & "</w:pPr></w:p></w:body></w:document>"
         window.App.Documents.Add().Paragraphs.List.Add(para)
         Dim quest = NewQuest(examNo, questNo, projectNo, "mogi" & examNo & "-project" & projectNo & ".docx")
         Dim task As clsWordQuest = Activator.CreateInstance(GetType(clsWordQuest).Assembly.GetType(String.Format("MOS365.Q{0}_{1:00}", examNo, questNo)))
