@@ -87,15 +87,15 @@ Public MustInherit Class clsWordQuest
     Public Overrides Sub BeforeOpen(Optional isRestore As Boolean = False)
         ' Fixed option values are written before MyBase.BeforeOpen runs. Of the status-bar items
         ' set here, only PageNumber is turned on.
-        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "ShowHiddenText", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "SQLSecurityCheck", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "FormattedPage", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Line", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Column", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "VerticalPos", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Section", CInt(0), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "PageNumber", CInt(1), RegistryValueKind.DWord)
-        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "ExpandHeadings", CInt(0), RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "ShowHiddenText", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "SQLSecurityCheck", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "FormattedPage", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Line", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Column", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "VerticalPos", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "Section", 0, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeStatusBarKey, "PageNumber", 1, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "ExpandHeadings", 0, RegistryValueKind.DWord)
 
         MyBase.BeforeOpen(isRestore)
     End Sub
@@ -526,10 +526,10 @@ Public MustInherit Class clsWordQuest
     ''' </summary>
     Public Sub SendEsc()
         Try
-            If CInt(_App.Hwnd) = 0 Then
+            If _App.Hwnd = 0 Then
                 ' 処理なし
             Else
-                NativeMethods.VALVITIXUtilSendEsc(CInt(_App.Hwnd))
+                NativeMethods.VALVITIXUtilSendEsc(_App.Hwnd)
             End If
         Catch ex As Exception
 
