@@ -499,8 +499,8 @@ Public MustInherit Class clsWordQuest
     Private Function getTargetNode(searchNodeList As XmlNodeList, targetName As String) As XmlNode
         Dim buildingBlocksNode As XmlNode = Nothing
 
-        For Each paraGraphNode As XmlNode In searchNodeList
-            For Each docPartChildNode As XmlNode In paraGraphNode.ChildNodes
+        For Each docPartNode As XmlNode In searchNodeList
+            For Each docPartChildNode As XmlNode In docPartNode.ChildNodes
                 If docPartChildNode.Name = "w:docPartPr" Then
                     For Each partChildNode As XmlNode In docPartChildNode.ChildNodes
                         If partChildNode.Name = "w:name" Then
@@ -510,7 +510,7 @@ Public MustInherit Class clsWordQuest
                                 buildingName = buildingAttribute.InnerText
                             End If
                             If buildingName = targetName Then
-                                buildingBlocksNode = paraGraphNode.CloneNode(True)
+                                buildingBlocksNode = docPartNode.CloneNode(True)
                                 Return buildingBlocksNode
                             End If
                         End If
