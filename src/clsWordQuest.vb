@@ -163,13 +163,13 @@ Public MustInherit Class clsWordQuest
         For Each strDocument As String In DocumentsKeyList
             ' Only subkeys named "Document ..." are compared; other subkeys are ignored.
             If strDocument.StartsWith("Document ") Then
-                Dim tmpRegEx As String = System.IO.Path.Combine(MOS365.clsMos.OfficeReadingLocationsKey, strDocument)
-                Dim tmpValue As Object = MOS365.clsCommon.GetRegValue(tmpRegEx, "File Path")
+                Dim tmpRegKeyPath As String = System.IO.Path.Combine(MOS365.clsMos.OfficeReadingLocationsKey, strDocument)
+                Dim tmpValue As Object = MOS365.clsCommon.GetRegValue(tmpRegKeyPath, "File Path")
                 If IsNothing(tmpValue) = False Then
                     If strExamFilePath = tmpValue.ToString Then
                         ' Setting "0 0" clears the remembered reading position. Only the first
                         ' matching entry is reset.
-                        clsCommon.SetRegValue(tmpRegEx, "Position", "0 0", RegistryValueKind.String)
+                        clsCommon.SetRegValue(tmpRegKeyPath, "Position", "0 0", RegistryValueKind.String)
                         Exit For
                     End If
                 End If
