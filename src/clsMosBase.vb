@@ -72,7 +72,6 @@ Public MustInherit Class clsMosBase
 
     Public Shared Function ExamFileName(sourceFileName As String, examNo As Short, categoryNo As Short) As String
         Dim mosExam As clsExam = My.Forms.fomStartMenu.Exam
-        Dim strExamNo As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extension As String = IO.Path.GetExtension(sourceFileName)
         ' For examNo 3, categoryNo 7 and "a.xlsx" this gives "mogi3-07.xlsx"; the category is
         ' padded to two digits.
@@ -80,7 +79,6 @@ Public MustInherit Class clsMosBase
     End Function
     Public Shared Function ExamFileNameNew(sourceFileName As String, examNo As Short, categoryNo As Short) As String
         Dim mosExam As clsExam = My.Forms.fomStartMenu.Exam
-        Dim strExamNo As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim extension As String = IO.Path.GetExtension(sourceFileName)
 
         ' Same inputs give "mogi3-project7.xlsx", with no padding on the category.

@@ -437,7 +437,6 @@ Public MustInherit Class clsWordQuest
     End Function
 
     Public Function isInnerParts(blocksName As String, targetName As String, chkWordList As List(Of String), Optional ignoreWordList As List(Of String) = Nothing) As Boolean
-        Dim strXmlFolderPath As String = ""
         Dim strTemplateBuildingBlocks As String = ""
         Dim strTempBuildingBlocksXml As String = ""
         Try
