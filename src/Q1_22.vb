@@ -12,7 +12,7 @@ Public Class Q1_22
 
 	Protected Overrides Function Mark() As Boolean
 		Dim cli As New clsResult()
-		Dim jsonString As String = ""
+		Dim unzipFolderPath As String = ""
 
 		logger.Info("QE01")
 
@@ -22,18 +22,18 @@ Public Class Q1_22
 
 			'採点対象ファイル
 			If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
-				jsonString = IO.Path.Combine(StudyCurrentFolderPath, "__mogi1-project8.docm")
+				unzipFolderPath = IO.Path.Combine(StudyCurrentFolderPath, "__mogi1-project8.docm")
 			Else
-				jsonString = IO.Path.Combine(StudyCurrentFolderPath, "__mogi1-22.docm")
+				unzipFolderPath = IO.Path.Combine(StudyCurrentFolderPath, "__mogi1-22.docm")
 			End If
 
-			If (jsonString.Length <= 0) Then
+			If (unzipFolderPath.Length <= 0) Then
 				Return False
 			End If
 
 			' Any failure in reading or parsing only adds a false result. The Word checks below
 			' still run.
-			vbaCodeDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(jsonString, "word\vbaData.xml")))
+			vbaCodeDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(unzipFolderPath, "word\vbaData.xml")))
 		Catch ex As Exception
 			cli.AddResult(False)
 		End Try
