@@ -150,8 +150,8 @@ Public Class Q1_13
                         Else
                             ' In random order the project index is prefixed, for example index 3
                             ' gives "3_mogi1-project3.docx".
-                            Dim result As String = IO.Path.Combine(resultFolderPath, _ExamQuest.ProjectIndex() & "_" & questFileName)
-                            clsCommon.CopyFile(IO.Path.Combine(path, questFileName), result)
+                            Dim resultFilePath As String = IO.Path.Combine(resultFolderPath, _ExamQuest.ProjectIndex() & "_" & questFileName)
+                            clsCommon.CopyFile(IO.Path.Combine(path, questFileName), resultFilePath)
                         End If
                     End If
 
