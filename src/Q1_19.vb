@@ -100,7 +100,7 @@ Public Class Q1_19
         Dim backupFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19")
         Dim tmpRecoveryFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19_files")
 
-        Dim dataSourceFolderPath As String = Path.Combine(backupFolderPath, dataSourceName)
+        Dim dataSourceFilePath As String = Path.Combine(backupFolderPath, dataSourceName)
 
         ' The data source is read from the document before CloseOffice, because the document is
         ' gone after that.
@@ -122,7 +122,7 @@ Public Class Q1_19
                 Directory.CreateDirectory(backupFolderPath)
             End If
 
-            Using sw As New StreamWriter(dataSourceFolderPath, False, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using sw As New StreamWriter(dataSourceFilePath, False, System.Text.Encoding.GetEncoding("shift_jis"))
                 sw.WriteLine(dbName)
                 sw.WriteLine(dbQuery)
                 sw.Close()
