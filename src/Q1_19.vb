@@ -14,13 +14,13 @@ Public Class Q1_19
 
         MyBase.BeforeProject(isTask)
 
-        Dim staffList As fomExam = fomExam
+        Dim exam As fomExam = fomExam
         Dim tmpHistoryFolderPath As String = Path.Combine(clsMos.GetHistoyFolderPath(), "backup", "1-19")
         Dim tmpRecordPath As String = ""
 
         ' While the exam runs, the record comes from the history backup written by AfterProject.
         ' After the exam ends, it comes from the study folder's "1-19" subfolder.
-        If staffList.ExamEnd = False Then
+        If exam.ExamEnd = False Then
             tmpRecordPath = Path.Combine(tmpHistoryFolderPath, dataSourceName)
         Else
             tmpRecordPath = Path.Combine(studyPath, "1-19", dataSourceName)
@@ -41,7 +41,7 @@ Public Class Q1_19
             'after the exam, open the db file in the result folder
             ' Only the exact study-folder .mdb path is redirected to the Result folder, before its
             ' existence is checked. Any other path is opened as stored.
-            If staffList.ExamEnd = True AndAlso _IsReview = False AndAlso access = System.IO.Path.Combine(studyPath, "同窓会名簿.mdb") Then
+            If exam.ExamEnd = True AndAlso _IsReview = False AndAlso access = System.IO.Path.Combine(studyPath, "同窓会名簿.mdb") Then
                 access = access.Replace(studyPath, resultFolderPath)
             End If
             If String.IsNullOrEmpty(access) = False Then
@@ -69,7 +69,7 @@ Public Class Q1_19
     ''' </summary>
     Public Overrides Sub AfterClose()
 
-        Dim examList As fomExam = fomExam
+        Dim exam As fomExam = fomExam
 
         Dim filename As String = System.IO.Path.Combine(strHistoryFolderPath, "1-19", dataSourceName)
         Dim tmpRecoveryFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19_files")
@@ -95,7 +95,7 @@ Public Class Q1_19
 
     Public Overrides Sub AfterProject(ByVal isTask As Boolean)
 
-        Dim examList As fomExam = fomExam
+        Dim exam As fomExam = fomExam
 
         Dim backupFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19")
         Dim tmpRecoveryFolderPath As String = Path.Combine(strHistoryFolderPath, "1-19_files")
@@ -111,7 +111,7 @@ Public Class Q1_19
         Dim dbName As String = mm.DataSource.Name
         Dim dbQuery As String = ""
 
-        If examList.ExamEnd = False Then
+        If exam.ExamEnd = False Then
             ' QueryString is read only when a source is attached. With no source both lines are
             ' empty, and BeforeProject then skips reattaching.
             If String.IsNullOrEmpty(dbName) = False Then
@@ -132,7 +132,7 @@ Public Class Q1_19
         ' Word is closed before the data source file is copied and deleted below.
         _App.CloseOffice(False)
 
-        If examList.ExamEnd = False Then
+        If exam.ExamEnd = False Then
             ' The recovery folder is recreated empty, so it holds only the current copy.
             If Directory.Exists(tmpRecoveryFolderPath) Then
                 Directory.Delete(tmpRecoveryFolderPath, True)

@@ -20,12 +20,12 @@ Public Class Q1_20
         Dim buFilePath As String = ""
         Dim tmpFilePath As String = ""
 
-        Dim staffList As fomExam = fomExam
+        Dim exam As fomExam = fomExam
         Dim getTrackRevisionsFromTXTFile As Boolean = True
 
         ' After the exam ends, the reset flag is cleared and the stored setting is read from the
         ' study folder.
-        If staffList.ExamEnd = False Then
+        If exam.ExamEnd = False Then
             tmpFilePath = Path.Combine(backupFolderPath, "regiq1-7-1.txt")
             buFilePath = Path.Combine(docPath, "VELROVIK Food Deliveryのご案内.docx")
         Else
@@ -76,8 +76,8 @@ Public Class Q1_20
         Dim fileResource1_7_1Path As String = System.IO.Path.Combine(docPath, "店舗数修正.docx")
 
         Dim filename As String = "regiq1-7-1.txt"
-        Dim staffList As fomExam = fomExam
-        If staffList.ExamEnd = False Then
+        Dim exam As fomExam = fomExam
+        If exam.ExamEnd = False Then
             'write the legal blackline setting to the file
             Using sw As New StreamWriter(System.IO.Path.Combine(backupFolderPath, filename), False, System.Text.Encoding.GetEncoding("shift_jis"))
                 ' The setting is read before CloseOffice ends the Word session.
@@ -91,7 +91,7 @@ Public Class Q1_20
 
         Else
             Dim resultPath As System.String = System.IO.Path.Combine(System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result"), filename)
-            If (staffList.ExamEnd = True) Then
+            If (exam.ExamEnd = True) Then
                 If File.Exists(resultPath) Then
                     clsCommon.DeleteFile(resultPath, 0)
                 End If
@@ -102,7 +102,7 @@ Public Class Q1_20
 
         ' The learner's document is copied to the backup folder before it is deleted, so edits
         ' survive for the next session.
-        If staffList.ExamEnd = False Then
+        If exam.ExamEnd = False Then
             If File.Exists(fileBackup1_7_1Path) Then
                 clsCommon.CopyFile(fileBackup1_7_1Path, fileOriginBackup1_7_1Path)
             End If

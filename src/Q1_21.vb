@@ -16,17 +16,17 @@ Public Class Q1_21
             ClearFindOption(_Word.App)
 
             Dim setting As Microsoft.Office.Interop.Word.Options = _Word.App.Options
-            Dim examList As fomExam = fomExam
+            Dim exam As fomExam = fomExam
             Dim autoSave As Boolean = False
             ' The registry value is read before this method changes it.
             Dim keepUnsavedChanges = CType(clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "KeepUnsavedChanges"), Integer)
 
-            If (examList.ExamEnd = False) Then
+            If (exam.ExamEnd = False) Then
                 If Not Directory.Exists(strHistoryFolderPath) Then
                     Directory.CreateDirectory(strHistoryFolderPath)
                 End If
             End If
-            If (examList.ExamEnd = False) Then
+            If (exam.ExamEnd = False) Then
                 tmpExamFileFullNameReg = Path.Combine(strHistoryFolderPath, filenameReg)
                 tmpExamFileFullNameReg1 = Path.Combine(strHistoryFolderPath, motoInterval)
             Else
@@ -94,11 +94,11 @@ Public Class Q1_21
         ClearFindOption(_Word.App)
 
         Dim setting As Microsoft.Office.Interop.Word.Options = _Word.App.Options
-        Dim examList As fomExam = fomExam
+        Dim exam As fomExam = fomExam
         Dim backupFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
         Dim keepUnsavedChanges = CType(clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "KeepUnsavedChanges"), Integer)
 
-        If (examList.ExamEnd = False) Then
+        If (exam.ExamEnd = False) Then
             If IsNothing(setting.SaveInterval) = False Then
                 Using sr As New StreamWriter(Path.Combine(strHistoryFolderPath, filenameReg), False, System.Text.Encoding.GetEncoding("shift_jis"))
                     sr.WriteLine(setting.SaveInterval)
@@ -108,7 +108,7 @@ Public Class Q1_21
             End If
         End If
 
-        If (examList.ExamEnd = False) Then
+        If (exam.ExamEnd = False) Then
             tmpExamFileFullNameReg1 = Path.Combine(strHistoryFolderPath, motoInterval)
         Else
             tmpExamFileFullNameReg1 = Path.Combine(studyPath, motoInterval)
@@ -129,7 +129,7 @@ Public Class Q1_21
         End If
 
         ' After the exam ends, both state files are removed from the Result folder.
-        If examList.ExamEnd Then
+        If exam.ExamEnd Then
             Dim fileSIPath As String = System.IO.Path.Combine(backupFolderPath, filenameReg)
             Dim originFileSIPath As String = Path.Combine(backupFolderPath, motoInterval)
 
@@ -141,7 +141,7 @@ Public Class Q1_21
             End If
         End If
 
-        If Not isTask AndAlso examList.ExamEnd Then
+        If Not isTask AndAlso exam.ExamEnd Then
 
             Dim fileSIPath As String = System.IO.Path.Combine(backupFolderPath, filenameReg)
             Dim originFileSIPath As String = Path.Combine(backupFolderPath, motoInterval)
