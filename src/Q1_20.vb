@@ -21,7 +21,7 @@ Public Class Q1_20
         Dim tmpFilePath As String = ""
 
         Dim exam As fomExam = fomExam
-        Dim getTrackRevisionsFromTXTFile As Boolean = True
+        Dim legalBlacklineFromFile As Boolean = True
 
         ' After the exam ends, the reset flag is cleared and the stored setting is read from the
         ' study folder.
@@ -41,9 +41,9 @@ Public Class Q1_20
                 ' Write. Empty or non-numeric content makes CInt throw, and this method has no
                 ' Try.
                 If CInt(sr.ReadToEnd) = 0 Then
-                    getTrackRevisionsFromTXTFile = False
+                    legalBlacklineFromFile = False
                 Else
-                    getTrackRevisionsFromTXTFile = True
+                    legalBlacklineFromFile = True
                 End If
 
                 sr.Close()
@@ -58,7 +58,7 @@ Public Class Q1_20
             If Not System.IO.File.Exists(tmpFilePath) Then
                 _Word.App.DefaultLegalBlackline = False
             Else
-                _Word.App.DefaultLegalBlackline = getTrackRevisionsFromTXTFile
+                _Word.App.DefaultLegalBlackline = legalBlacklineFromFile
             End If
         End If
 
