@@ -95,7 +95,7 @@ Public Class Q1_21
 
         Dim setting As Microsoft.Office.Interop.Word.Options = _Word.App.Options
         Dim exam As fomExam = fomExam
-        Dim backupFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
+        Dim resultFolderPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
         Dim keepUnsavedChanges = CType(clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "KeepUnsavedChanges"), Integer)
 
         If (exam.ExamEnd = False) Then
@@ -130,8 +130,8 @@ Public Class Q1_21
 
         ' After the exam ends, both state files are removed from the Result folder.
         If exam.ExamEnd Then
-            Dim fileSIPath As String = System.IO.Path.Combine(backupFolderPath, filenameReg)
-            Dim originFileSIPath As String = Path.Combine(backupFolderPath, motoInterval)
+            Dim fileSIPath As String = System.IO.Path.Combine(resultFolderPath, filenameReg)
+            Dim originFileSIPath As String = Path.Combine(resultFolderPath, motoInterval)
 
             If File.Exists(fileSIPath) Then
                 File.Delete(fileSIPath)
@@ -143,8 +143,8 @@ Public Class Q1_21
 
         If Not isTask AndAlso exam.ExamEnd Then
 
-            Dim fileSIPath As String = System.IO.Path.Combine(backupFolderPath, filenameReg)
-            Dim originFileSIPath As String = Path.Combine(backupFolderPath, motoInterval)
+            Dim fileSIPath As String = System.IO.Path.Combine(resultFolderPath, filenameReg)
+            Dim originFileSIPath As String = Path.Combine(resultFolderPath, motoInterval)
 
             If File.Exists(fileSIPath) Then
                 File.Delete(fileSIPath)
