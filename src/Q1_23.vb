@@ -13,21 +13,21 @@ Public Class Q1_23
 		Try
 			Dim doc As Word.Document = _Word.App.ActiveDocument
 
-			Dim FieldCount = 0
-			Dim XECount = 0
+			Dim pdcaEntryCount = 0
+			Dim allFieldCount = 0
 
-			' XECount counts every field, not only index entries. The document must therefore hold
+			' allFieldCount counts every field, not only index entries. The document must therefore hold
 			' exactly two fields, one of which is this XE field at 11 pt.
 			For Each iFld As Word.Field In doc.Fields
 				'フィールド判定
 				If (iFld.Type = Word.WdFieldType.wdFieldIndexEntry AndAlso iFld.Code.Text.Trim = "XE ""the PDCA Cycle""" AndAlso iFld.Code.Font.Size = 11) Then
-					FieldCount += 1
+					pdcaEntryCount += 1
 				End If
-				XECount += 1
+				allFieldCount += 1
 			Next
 
-			cli.AddResult(If(FieldCount = 1, True, False))
-			cli.AddResult(If(XECount = 2, True, False))
+			cli.AddResult(If(pdcaEntryCount = 1, True, False))
+			cli.AddResult(If(allFieldCount = 2, True, False))
 
 			doc.UndoClear()
 		Catch ex As Exception
