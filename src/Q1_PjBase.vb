@@ -19,7 +19,7 @@ Public Class Q1_Pj6Base
 			MyBase.BeforeOpen(isRestore)
 
 			'20200730
-			Dim _ResultFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
+			Dim _StudyFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
 													   clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
 			Dim _backupFolerPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
@@ -44,24 +44,24 @@ Public Class Q1_Pj6Base
 					_QuestPjFolder = IO.Path.Combine(_backupFolerPath, "1-19_files")
 				Else
 					If _IsReview = False Then
-						_QuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-19_files")
+						_QuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-19_files")
 						' Only this branch sets _ResultQuestPjFolder. In every other case the
 						' Result copy below does not run.
 						_ResultQuestPjFolder = IO.Path.Combine(_ResultFolderResult, "1-19_files")
 					Else
-						_QuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-19_files")
+						_QuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-19_files")
 					End If
 				End If
 				If IO.Directory.Exists(_QuestPjFolder) Then
 					For Each fileName In Directory.GetFiles(_QuestPjFolder)
-						clsCommon.CopyFile(fileName, IO.Path.Combine(_ResultFolderPath, Path.GetFileName(fileName)))
+						clsCommon.CopyFile(fileName, IO.Path.Combine(_StudyFolderPath, Path.GetFileName(fileName)))
 					Next
 					For Each dirName In Directory.GetDirectories(_QuestPjFolder)
 						Try
 							' Each subfolder is restored as a same-named subfolder of the study
 							' folder, overwriting. A failure in one subfolder is caught so the
 							' remaining subfolders are still copied.
-							My.Computer.FileSystem.CopyDirectory(dirName, IO.Path.Combine(_ResultFolderPath, IO.Path.GetFileName(dirName)), True)
+							My.Computer.FileSystem.CopyDirectory(dirName, IO.Path.Combine(_StudyFolderPath, IO.Path.GetFileName(dirName)), True)
 						Catch ex As Exception
 
 						End Try
@@ -240,7 +240,7 @@ Public Class Q1_Pj4Base
 			'clsCommon.Progの開始がなぜか数分かかる。
 			'この数分の間を上手く回避するためUSEROPTIONSはここで修正しない。他クラスにて。
 
-			Dim _ResultFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
+			Dim _StudyFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
 													   clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 			Dim _backupFolerPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
@@ -256,7 +256,7 @@ Public Class Q1_Pj4Base
 			If fomExam.ExamEnd = False Then
 				_QuestPjFolder = IO.Path.Combine(_backupFolerPath, "1-14")
 			Else
-				_QuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-14")
+				_QuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-14")
 			End If
 
 			If IO.Directory.Exists(_QuestPjFolder) = False Then
@@ -299,7 +299,7 @@ Public Class Q1_Pj4Base
 			If fomExam.ExamEnd = False Then
 				_taskPath = IO.Path.Combine(_backupFolerPath, _fileName)
 			Else
-				_taskPath = IO.Path.Combine(_ResultFolderPath, _fileName)
+				_taskPath = IO.Path.Combine(_StudyFolderPath, _fileName)
 			End If
 
 			' With no saved style file, the Office quick styles folder keeps whatever file it
@@ -386,7 +386,7 @@ Public Class Q1_Pj2Base
 			MyBase.BeforeOpen(isRestore)
 
 
-			Dim _ResultFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
+			Dim _StudyFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
 													   clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
 			Dim _ResourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(1)
@@ -407,8 +407,8 @@ Public Class Q1_Pj2Base
 					_QuestPjFolder = IO.Path.Combine(_backupFolerPath, "1-06")
 					_ResultQuestPjFolder = IO.Path.Combine(_backupFolerPath, "1-06_Answer")
 				Else
-					_QuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-06")
-					_ResultQuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-06_Answer")
+					_QuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-06")
+					_ResultQuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-06_Answer")
 				End If
 
 				If IO.Directory.Exists(_QuestPjFolder) = False Then
@@ -442,7 +442,7 @@ Public Class Q1_Pj2Base
 				If fomExam.ExamEnd = False Then
 					_pathNormal = IO.Path.Combine(_backupFolerPath, _fileName)
 				Else
-					_pathNormal = IO.Path.Combine(_ResultFolderPath, _fileName)
+					_pathNormal = IO.Path.Combine(_StudyFolderPath, _fileName)
 				End If
 				If IO.File.Exists(_pathNormal) Then
 					clsCommon.CopyFile(_pathNormal, _sourcePath)
@@ -460,7 +460,7 @@ Public Class Q1_Pj2Base
 				If fomExam.ExamEnd = False Then
 					_pathNormal = IO.Path.Combine(_backupFolerPath, _fileName)
 				Else
-					_pathNormal = IO.Path.Combine(_ResultFolderPath, _fileName)
+					_pathNormal = IO.Path.Combine(_StudyFolderPath, _fileName)
 				End If
 				' A saved building block replaces the installed one. Resources are copied only
 				' when nothing is installed, so an existing installed file is never
@@ -555,7 +555,7 @@ Public Class Q1_Pj1Base
 			' ファイルをコピー
 			MyBase.BeforeOpen(isRestore)
 
-			Dim _ResultFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
+			Dim _StudyFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
 													   clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
 			Dim _backupFolerPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
@@ -577,7 +577,7 @@ Public Class Q1_Pj1Base
 				If fomExam.ExamEnd = False Then
 					_pathNormal = IO.Path.Combine(_backupFolerPath2, _fileName)
 				Else
-					_pathNormal = IO.Path.Combine(_ResultFolderPath, _fileName)
+					_pathNormal = IO.Path.Combine(_StudyFolderPath, _fileName)
 				End If
 				' Saved file first. Resources are used only when no building block is
 				' installed yet.
@@ -602,8 +602,8 @@ Public Class Q1_Pj1Base
 					_QuestPjFolder = IO.Path.Combine(_backupFolerPath2, "1-03")
 					_ResultQuestPjFolder = IO.Path.Combine(_backupFolerPath2, "1-03_Answer")
 				Else
-					_QuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-03")
-					_ResultQuestPjFolder = IO.Path.Combine(_ResultFolderPath, "1-03_Answer")
+					_QuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-03")
+					_ResultQuestPjFolder = IO.Path.Combine(_StudyFolderPath, "1-03_Answer")
 				End If
 
 				If IO.Directory.Exists(_QuestPjFolder) = False Then
