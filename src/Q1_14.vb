@@ -20,7 +20,7 @@ Public Class Q1_14
 
         ' The learner saves the template into Word's Quick Styles folder; this is where it is
         ' picked up.
-        Dim historyTemplateFilePath = IO.Path.Combine(GetQuickStylesPath(clsCommon.IsStoreOffice), strNewStyleName)
+        Dim quickStyleFilePath = IO.Path.Combine(GetQuickStylesPath(clsCommon.IsStoreOffice), strNewStyleName)
 
         ' Word is closed first so Normal.dotm and the template can be copied over and deleted.
         _App.CloseOffice(False)
@@ -54,9 +54,9 @@ Public Class Q1_14
             clsCommon.CopyFile(historyErrorNormalFilePath, templatesNormalFilePath)
         End If
         ' Copy then delete, so the template no longer shows in Quick Styles for later tasks.
-        If IO.File.Exists(historyTemplateFilePath) Then
-            clsCommon.CopyFile(historyTemplateFilePath, historyErrorTemplateFilePath)
-            clsCommon.DeleteFile(historyTemplateFilePath, 0)
+        If IO.File.Exists(quickStyleFilePath) Then
+            clsCommon.CopyFile(quickStyleFilePath, historyErrorTemplateFilePath)
+            clsCommon.DeleteFile(quickStyleFilePath, 0)
         End If
 
         ' After the exam ends, the history and Result leftovers of this task are all removed.
@@ -87,9 +87,9 @@ Public Class Q1_14
         _App.CloseOffice(False)
 
         Dim strNewStyleName As String = "会報スタイル.dotx"
-        Dim historyTemplateFilePath = IO.Path.Combine(GetQuickStylesPath(clsCommon.IsStoreOffice), strNewStyleName)
-        If IO.File.Exists(historyTemplateFilePath) Then
-            clsCommon.DeleteFile(historyTemplateFilePath, 0)
+        Dim quickStyleFilePath = IO.Path.Combine(GetQuickStylesPath(clsCommon.IsStoreOffice), strNewStyleName)
+        If IO.File.Exists(quickStyleFilePath) Then
+            clsCommon.DeleteFile(quickStyleFilePath, 0)
         End If
         If IO.File.Exists(IO.Path.Combine(strHistoryFolderPath, strNewStyleName)) Then
             clsCommon.DeleteFile(IO.Path.Combine(strHistoryFolderPath, strNewStyleName), 0)
