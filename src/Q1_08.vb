@@ -29,7 +29,7 @@ Public Class Q1_08
             Dim wdDoc As Word.Document = _Word.App.ActiveDocument
             Dim wdParas As Word.Paragraphs = wdDoc.Paragraphs
             Dim wdParaCount As Integer = wdParas.Count
-            Dim bibliCollar As Integer = 0
+            Dim bibliHeading As Integer = 0
             Dim bibliAuthor As Integer = 0
 
             ' This early return skips the QE02 log and UndoClear.
@@ -52,14 +52,14 @@ Public Class Q1_08
                     End If
                 End If
                 If paraText.StartsWith("参照文献") Then
-                    bibliCollar = pCntr
+                    bibliHeading = pCntr
                 End If
             Next
 
             ' Paragraph indices are 1-based. A value of 0 means no match was found.
             tkResult.AddResult(bibliAuthor = 12)
 
-            tkResult.AddResult(bibliCollar = 11)
+            tkResult.AddResult(bibliHeading = 11)
 
 
             wdDoc.UndoClear()
