@@ -99,7 +99,7 @@ Public Class Q1_02
 
         Try
             Dim wdDoc As Word.Document = _Word.App.ActiveDocument
-            Dim wdDocLookQuickParts As Boolean = True
+            Dim noCopyrightQuickPart As Boolean = True
 
             For Each template As Word.Template In _Word.App.Templates
                 ' Templates are matched by exact file name. The entry type is matched by its name
@@ -109,14 +109,14 @@ Public Class Q1_02
                     For i As Integer = 1 To template.BuildingBlockEntries.Count
                         If template.BuildingBlockEntries.Item(i).Name = "著作権表示" Then
                             If template.BuildingBlockEntries.Item(i).Type.Name = "クイック パーツ" Then
-                                wdDocLookQuickParts = False
+                                noCopyrightQuickPart = False
                             End If
                         End If
                     Next
                 End If
             Next
 
-            tkResult.AddResult(wdDocLookQuickParts)
+            tkResult.AddResult(noCopyrightQuickPart)
 
             wdDoc.UndoClear()
         Catch ex As Exception
