@@ -73,8 +73,8 @@ Public Class Q1_01
 			'不要なフォルダを削除する（1-3とそこに含まれるNormal 問題フォルダ、1-3_Answerとそこに含まれるNormal　答えフォルダ）
 
 			Dim _sourceTemplatesFile As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)               '20201013　Officeのバージョンによってデータ場所任せに変更
-			Dim _backupQuestFolder As String = IO.Path.Combine(_ResultFolerPath, "1-03")
-			Dim _backupAnswerFolder As String = IO.Path.Combine(_ResultFolerPath, "1-03_Answer")
+			Dim _resultQuestFolder As String = IO.Path.Combine(_ResultFolerPath, "1-03")
+			Dim _resultAnswerFolder As String = IO.Path.Combine(_ResultFolerPath, "1-03_Answer")
 			Dim _taskQuestFolder As String = IO.Path.Combine(_backupFolerPath, "1-03")
 			Dim _taskAnswerFolder As String = IO.Path.Combine(_backupFolerPath, "1-03_Answer")
 
@@ -109,12 +109,12 @@ Public Class Q1_01
 				End If
 
 
-				If IO.Directory.Exists(_backupQuestFolder) = True Then
-					IO.Directory.Delete(_backupQuestFolder, True)
+				If IO.Directory.Exists(_resultQuestFolder) = True Then
+					IO.Directory.Delete(_resultQuestFolder, True)
 				End If
 
-				If IO.Directory.Exists(_backupAnswerFolder) = True Then
-					IO.Directory.Delete(_backupAnswerFolder, True)
+				If IO.Directory.Exists(_resultAnswerFolder) = True Then
+					IO.Directory.Delete(_resultAnswerFolder, True)
 				End If
 			End If
 		Catch ex As Exception
