@@ -63,13 +63,13 @@ Public Class Q1_06
             IO.Directory.Delete(resFolder1_06_AnswerPath, True)
         End If
         If exam.ExamEnd Then
-            Dim sv1_06Answer As String = IO.Path.Combine(ansFolderPath, resFolder1_06)
-            Dim sv1_06_AnswerAnswer As String = IO.Path.Combine(ansFolderPath, resFolder1_06_Answer)
-            If IO.Directory.Exists(sv1_06Answer) Then
-                IO.Directory.Delete(sv1_06Answer, True)
+            Dim ans1_06Path As String = IO.Path.Combine(ansFolderPath, resFolder1_06)
+            Dim ans1_06_AnswerPath As String = IO.Path.Combine(ansFolderPath, resFolder1_06_Answer)
+            If IO.Directory.Exists(ans1_06Path) Then
+                IO.Directory.Delete(ans1_06Path, True)
             End If
-            If IO.Directory.Exists(sv1_06_AnswerAnswer) Then
-                IO.Directory.Delete(sv1_06_AnswerAnswer, True)
+            If IO.Directory.Exists(ans1_06_AnswerPath) Then
+                IO.Directory.Delete(ans1_06_AnswerPath, True)
             End If
         End If
         ' Building-block and theme-color handling runs only for non-task runs.
