@@ -26,23 +26,23 @@ Public Class Q2_Pj7Base
             Dim objForm As fomExam = fomExam
 
             Dim themeFileName As String = "清里高原荘.thmx"
-            Dim src As String = System.IO.Path.Combine(docThemePath, themeFileName)
-            Dim dest As String = ""
+            Dim docThemeFile As String = System.IO.Path.Combine(docThemePath, themeFileName)
+            Dim savedThemeFile As String = ""
 
             ' OFFICEを終了
             _App.CloseOffice(False)
 
             If (objForm.ExamEnd = False) Then
-                dest = System.IO.Path.Combine(strHistoryFolderPath, themeFileName)
+                savedThemeFile = System.IO.Path.Combine(strHistoryFolderPath, themeFileName)
             Else
-                dest = System.IO.Path.Combine(path, themeFileName)
+                savedThemeFile = System.IO.Path.Combine(path, themeFileName)
             End If
 
 
             ' The copy runs from the saved copy onto the live theme only. With no saved copy the
             ' live theme is left untouched, and no backup is taken here.
-            If (System.IO.File.Exists(dest)) Then
-                clsCommon.CopyFile(dest, src)
+            If (System.IO.File.Exists(savedThemeFile)) Then
+                clsCommon.CopyFile(savedThemeFile, docThemeFile)
             End If
 
         Catch ex As Exception
