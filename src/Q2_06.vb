@@ -49,7 +49,7 @@ Public Class Q2_06
                         ' connected instead, reading every row of the sheet named リスト.
                         If File.Exists(reqDataSourcePath) Then
                             Dim strDdataSourcePath As String = ""
-                            Dim strDataSourceName As String = ""
+                            Dim strDataSourceQuery As String = ""
 
                             'データの読み込み
                             Using sr As New IO.StreamReader(reqDataSourcePath, Text.Encoding.GetEncoding("shift_jis"))
@@ -57,7 +57,7 @@ Public Class Q2_06
                                 ' used as the file to open, then its query string, passed as
                                 ' SQLStatement below.
                                 strDdataSourcePath = sr.ReadLine
-                                strDataSourceName = sr.ReadLine
+                                strDataSourceQuery = sr.ReadLine
 
                                 sr.Close()
                             End Using
@@ -70,11 +70,11 @@ Public Class Q2_06
                             End If
                             'データソースを開いていたら
                             If (Not String.IsNullOrEmpty(strDdataSourcePath)) AndAlso File.Exists(strDdataSourcePath) AndAlso
-                                (Not String.IsNullOrEmpty(strDataSourceName)) AndAlso ExamFormWK.ExamEnd = True AndAlso Not _IsReview Then
+                                (Not String.IsNullOrEmpty(strDataSourceQuery)) AndAlso ExamFormWK.ExamEnd = True AndAlso Not _IsReview Then
                                 ' The source is reopened only after the exam ends and outside
                                 ' review.
                                 'メールマージウィザードによりデータソースを接続する
-                                .OpenDataSource(strDdataSourcePath, SQLStatement:=strDataSourceName)
+                                .OpenDataSource(strDdataSourcePath, SQLStatement:=strDataSourceQuery)
                                 'DBパスを置き換えてファイルを保存する
                                 _Word.App.ActiveDocument.Save()
                             End If
@@ -138,11 +138,11 @@ Public Class Q2_06
         ' still open.
         Dim mm0 As Word.MailMerge = _Word.App.ActiveDocument.MailMerge
         Dim dataSourceName0 As String = mm0.DataSource.Name
-        Dim DataSourcePath0 As String = ""
+        Dim DataSourceQuery0 As String = ""
         ' The query string is read only when a data source is connected; otherwise an empty second
         ' line is saved.
         If Not String.IsNullOrEmpty(dataSourceName0) Then
-            DataSourcePath0 = mm0.DataSource.QueryString
+            DataSourceQuery0 = mm0.DataSource.QueryString
         End If
         'アクティブレコード、差し込みデータを設定する
         If ExamFormWK.ExamEnd = False Then
@@ -169,7 +169,7 @@ Public Class Q2_06
             Using sw As New System.IO.StreamWriter(historyDataSourcePath, False, Text.Encoding.GetEncoding("shift_jis"))
 
                 sw.WriteLine(dataSourceName0)
-                sw.WriteLine(DataSourcePath0)
+                sw.WriteLine(DataSourceQuery0)
                 sw.Close()
 
             End Using
