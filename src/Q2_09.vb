@@ -82,16 +82,16 @@ Public Class Q2_09
         ' checks then reflect only this question.
         _App.CloseFile()
         Dim CurrentFilePath As String = ""
-        Dim backupFilePath As String = ""
+        Dim dataFilePath As String = ""
         Dim examFilePath As String = ""
 
         If _IsReview = False Or fomExam.ReviewMode = fomExam.ReviewModes.Project Then
             CurrentFilePath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-project3.docx")
-            backupFilePath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\mogi2-project3.docx")
+            dataFilePath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\mogi2-project3.docx")
             examFilePath = IO.Path.Combine(backupFolderPath, "mogi2-project3.docx")
         Else
             CurrentFilePath = IO.Path.Combine(StudyCurrentFolderPath, "mogi2-09.docx")
-            backupFilePath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\examfile\2-09.docx")
+            dataFilePath = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "data\2\examfile\2-09.docx")
             examFilePath = IO.Path.Combine(backupFolderPath, "mogi2-09.docx")
         End If
 
@@ -121,7 +121,7 @@ Public Class Q2_09
 
                 Else
 
-                    clsCommon.CopyFile(backupFilePath, CurrentFilePath)
+                    clsCommon.CopyFile(dataFilePath, CurrentFilePath)
 
                     _Word.App.Documents.Open(CurrentFilePath, , , , "2024")
 
@@ -134,7 +134,7 @@ Public Class Q2_09
                 If System.IO.File.Exists(examFilePath) = True Then
                     clsCommon.CopyFile(examFilePath, CurrentFilePath)
                 Else
-                    clsCommon.CopyFile(backupFilePath, CurrentFilePath)
+                    clsCommon.CopyFile(dataFilePath, CurrentFilePath)
 
                 End If
 
@@ -152,7 +152,7 @@ Public Class Q2_09
                 _Word.App.Documents.Open(wordCurrent, , , , "2024")
 
             Catch ex As Exception
-                clsCommon.CopyFile(backupFilePath, CurrentFilePath)
+                clsCommon.CopyFile(dataFilePath, CurrentFilePath)
 
                 _Word.App.Documents.Open(CurrentFilePath, , , , "2024")
 
