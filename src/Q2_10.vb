@@ -65,12 +65,12 @@ Public Class Q2_10
                     Next
                 Next
 
-                ' dic records whether unprotecting succeeded without the expected password. If it
-                ' did, a False result is recorded and protection is put back.
-                Dim dic As Boolean = False
+                ' isUnprotected records whether unprotecting succeeded without the expected password.
+                ' If it did, a False result is recorded and protection is put back.
+                Dim isUnprotected As Boolean = False
                 Try
                     .Unprotect("")
-                    dic = True
+                    isUnprotected = True
                     res.AddResult(False)
                     .Protect(ptProject, , "")
                 Catch ex As Exception
@@ -80,7 +80,7 @@ Public Class Q2_10
                 Try
                     ' This runs only when the first attempt failed. Unprotecting with the expected
                     ' password records True, and a failure records False.
-                    If dic = False Then
+                    If isUnprotected = False Then
                         .Unprotect("1234")
                         res.AddResult(True)
                         .Protect(ptProject, , "1234")
