@@ -239,7 +239,7 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
     ''' </summary>
     Protected Overrides Function Mark() As Boolean
         Dim objResult As New clsResult
-        Dim dataFile As String = ""
+        Dim xmlFolderPath As String = ""
         Dim templatexFilePath As String = ""
 
         logger.Info("QE01")
@@ -288,12 +288,12 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
 
             Dim xmlnsManagerAnswer As New XmlNamespaceManager(xmlNodetable)
             clsXml.AddNamespace(xmlnsManagerAnswer)
-            ' dataFile is used as a folder that holds the unpacked parts of Normal.dotm. If it is
+            ' xmlFolderPath is the folder that holds the unpacked parts of Normal.dotm. If it is
             ' empty, the style check is skipped and only the shadow result counts.
-            dataFile = clsWordQuest.WriteWordXML(clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice))
+            xmlFolderPath = clsWordQuest.WriteWordXML(clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice))
             templatexFilePath = clsMos.GetTemplatesNormalFileExpandPath(clsCommon.IsStoreOffice)
-            If dataFile.Length > 0 Then
-                xmlDocumentAnswer.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(dataFile, "word\styles.xml")))
+            If xmlFolderPath.Length > 0 Then
+                xmlDocumentAnswer.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(xmlFolderPath, "word\styles.xml")))
                 Dim nodeList As XmlNodeList = xmlDocumentAnswer.SelectNodes("//w:style", xmlnsManagerAnswer)
 
                 For Each selectedNode As XmlNode In nodeList
@@ -313,7 +313,7 @@ Public Class Q2_01 : Inherits Q2_Pj1Base
             objResult.AddResult(False)
         Finally
             ' Runs even after an exception, with empty paths if unpacking never happened.
-            clsWordQuest.DeleteWordXML(dataFile, templatexFilePath)
+            clsWordQuest.DeleteWordXML(xmlFolderPath, templatexFilePath)
         End Try
         logger.Info("QE02")
         Return objResult.IsRight

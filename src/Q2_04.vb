@@ -113,7 +113,7 @@ Public Class Q2_04 : Inherits Q2_Pj1Base
     ''' </summary>
     Protected Overrides Function Mark() As Boolean
         Dim objResult As New clsResult
-        Dim templatexFile As String = ""
+        Dim xmlFolderPath As String = ""
 
         logger.Info("QE01")
 
@@ -131,13 +131,13 @@ Public Class Q2_04 : Inherits Q2_Pj1Base
             clsXml.AddNamespace(xmlnsManager)
             ' Folder name is "__" plus the document name, e.g. "__移住案内原本.docm" under
             ' StudyCurrentFolderPath.
-            templatexFile = Path.Combine(StudyCurrentFolderPath, "__" & doc.Name)
+            xmlFolderPath = Path.Combine(StudyCurrentFolderPath, "__" & doc.Name)
 
-            If templatexFile.Length > 0 Then
+            If xmlFolderPath.Length > 0 Then
                 ' The wne prefix is declared here because the macro list in vbaData.xml uses it.
                 xmlnsManager.AddNamespace("wne", "http://schemas.microsoft.com/office/word/2006/wordml")
-                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(templatexFile, "word\vbaData.xml")))
-                If templatexFile.Length > 0 Then
+                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(xmlFolderPath, "word\vbaData.xml")))
+                If xmlFolderPath.Length > 0 Then
                     Dim nodes As XmlNodeList = xmlDocument.SelectNodes("//wne:mcds/wne:mcd", xmlnsManager)
 
                     ' Names are compared exactly, including the PROJECT.NEWMACROS prefix. An mcd
