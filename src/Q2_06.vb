@@ -153,7 +153,7 @@ Public Class Q2_06
             'データを一時保存する
 
             Dim lngActiveRecord As Integer = CInt(mm0.DataSource.ActiveRecord)
-            Dim lngViewMailMergeFieldCodes As Integer = CInt(mm0.ViewMailMergeFieldCodes)
+            Dim lngViewMailMergeFieldCodes As Integer = mm0.ViewMailMergeFieldCodes
             ' False overwrites the previous save instead of appending, so BeforeProject always
             ' reads this session's two values.
             Using sw As New System.IO.StreamWriter(historyDataSettingSourcePath, False, Text.Encoding.GetEncoding("shift_jis"))

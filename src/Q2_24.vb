@@ -22,7 +22,7 @@ Public Class Q2_24
         MyBase.BeforeProject(isTask)
         If isTask = True Then
             ' Runs only when a task starts, not when the whole project starts.
-            CType(_Word.App.ActiveDocument, WD._Document).Bibliography.BibliographyStyle = "APA"
+            _Word.App.ActiveDocument.Bibliography.BibliographyStyle = "APA"
         End If
 
     End Sub
