@@ -21,7 +21,7 @@ Public Class Q2_22
                 ' If no style has this local name, none of the four font checks adds a result.
                 For Each st As Word.Style In _Word.App.ActiveDocument.Styles
                     If st.NameLocal = "図表目次" Then
-                        result.AddResult(CInt(st.Font.Color) = -16777216)
+                        result.AddResult(st.Font.Color = Word.WdColor.wdColorAutomatic)
                         result.AddResult(st.Font.Bold = True)
                         result.AddResult(st.Font.Italic = 0)
                         result.AddResult(st.Font.Size = 10)
