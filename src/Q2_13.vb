@@ -48,8 +48,7 @@ Public Class Q2_13
 
                     ' The first caption match decides the number check and ends the loop.
                     If existC Then
-                        Dim vV As String = nodeElement.ParentNode.ParentNode.InnerText
-                        res.AddResult(vV.Contains("2"))
+                        res.AddResult(nodeElement.ParentNode.ParentNode.InnerText.Contains("2"))
                         Exit For
                     End If
                 Next
