@@ -33,7 +33,7 @@ Public Class Q2_06
                 Dim reqDataSettingSourcePath As String = ""
                 ' While the exam is still running, the values come from the backup copy saved by
                 ' AfterProject; otherwise they come from the 2-06 folder under the study path.
-                If ExamFormWK.ExamEnd = False AndAlso True Then
+                If ExamFormWK.ExamEnd = False Then
 
                     reqDataSourcePath = Path.Combine(historyFolderPath, dataSourceName)
                     reqDataSettingSourcePath = Path.Combine(historyFolderPath, dataSettingSourceName)
