@@ -12,7 +12,7 @@ Public Class Q3_23
         logger.Info("QE01")
 
         Try
-            Dim paras As Word.Paragraphs = (DirectCast(_Word.App, Word._Application)).ActiveDocument.Paragraphs
+            Dim paras As Word.Paragraphs = _Word.App.ActiveDocument.Paragraphs
             Dim i As Integer = 1
             ' Only the paragraph starting with this session text must be double-struck and not
             ' underlined. Any other paragraph with double strikethrough fails the task and ends

@@ -80,7 +80,7 @@ Public Class Q3_24
         logger.Info("QE01")
 
         Try
-            Dim objDoc As Word.Document = (DirectCast(_Word.App, Word._Application)).ActiveDocument
+            Dim objDoc As Word.Document = _Word.App.ActiveDocument
 
             ' テーマを参加者募集にする
             Result.AddResult(File.Exists(Path.Combine(clsMos.GetDocumentThemesPath(clsCommon.IsStoreOffice), "参加者募集.thmx")))

@@ -12,7 +12,7 @@ Public Class Q3_25
         logger.Info("QE01")
 
         Try
-            Dim objDoc As Word.Document = (DirectCast(_Word.App, Word._Application)).ActiveDocument
+            Dim objDoc As Word.Document = _Word.App.ActiveDocument
 
             ' Exactly one index is required; zero or several indexes fail the task.
             If objDoc.Indexes.Count = 1 Then
