@@ -28,7 +28,7 @@ Public Class Q3_25
                 Result.AddResult(objDoc.Indexes.Format = Word.WdIndexFormat.wdIndexClassic)
                 Result.AddResult(objDoc.Indexes(1).TabLeader = Word.WdTabLeader.wdTabLeaderDots)
                 Result.AddResult(objDoc.Indexes(1).RightAlignPageNumbers = True)
-                Result.AddResult(objDoc.Indexes(1).IndexLanguage = 1041)   '日本語
+                Result.AddResult(objDoc.Indexes(1).IndexLanguage = Word.WdLanguageID.wdJapanese)   '日本語
                 Result.AddResult(objDoc.Indexes(1).Filter = Word.WdIndexFilter.wdIndexFilterAiueo)
                 Result.AddResult(objDoc.Indexes(1).NumberOfColumns = 3)
             Else
