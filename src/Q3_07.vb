@@ -93,11 +93,11 @@ Public Class Q3_07
         docPath = doc.FullName
         Dim mail As MailMerge = doc.MailMerge
         ' Name is empty when no source is attached; the query is read only when a source exists.
-        Dim str樣式 As String = mail.DataSource.Name
-        Dim str樣式QueryString = ""
+        Dim strDataSourceName As String = mail.DataSource.Name
+        Dim strDataSourceQuery = ""
         If mainForm.ExamEnd = False Then
-            If String.IsNullOrEmpty(str樣式) = False Then
-                str樣式QueryString = mail.DataSource.QueryString
+            If String.IsNullOrEmpty(strDataSourceName) = False Then
+                strDataSourceQuery = mail.DataSource.QueryString
             End If
 
             If Directory.Exists(strHistoyFolderPath) = False Then
@@ -106,8 +106,8 @@ Public Class Q3_07
             ' Two lines are always written, so with no source both lines are empty and
             ' BeforeProject attaches nothing.
             Using sw As New StreamWriter(historyFilePath, False, System.Text.Encoding.GetEncoding("shift_jis"))
-                sw.WriteLine(str樣式)
-                sw.WriteLine(str樣式QueryString)
+                sw.WriteLine(strDataSourceName)
+                sw.WriteLine(strDataSourceQuery)
                 sw.Close()
             End Using
         End If
@@ -127,12 +127,12 @@ Public Class Q3_07
             ' Only the study-folder roster, and only when it is the attached source, is backed up.
             ' All copies finish before the deletes in the next loop run.
             For Each dataFile As String In System.IO.Directory.GetFiles(path)
-                If dataFile = str樣式 AndAlso str樣式 = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
+                If dataFile = strDataSourceName AndAlso strDataSourceName = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
                     clsCommon.CopyFile(dataFile, System.IO.Path.Combine(historyFilesFolder, IO.Path.GetFileName(dataFile)))
                 End If
             Next
             For Each dataFile As String In System.IO.Directory.GetFiles(path)
-                If dataFile = str樣式 AndAlso str樣式 = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
+                If dataFile = strDataSourceName AndAlso strDataSourceName = System.IO.Path.Combine(path, "森のみどり会名簿.xlsx") Then
                     clsCommon.DeleteFile(dataFile, 0)
                 End If
             Next
@@ -153,7 +153,7 @@ Public Class Q3_07
                 ' The document is copied to Result only when its source is the Result-folder
                 ' roster. In random order the copy is prefixed, e.g. ProjectIndex 2 gives
                 ' "2_mogi3-project3.docx".
-                If str樣式 = System.IO.Path.Combine(resultFolderPath, "森のみどり会名簿.xlsx") Then
+                If strDataSourceName = System.IO.Path.Combine(resultFolderPath, "森のみどり会名簿.xlsx") Then
                     If _ExamQuest.IsRandom Then
                         Dim missingFileName As String = System.IO.Path.Combine(resultFolderPath, _ExamQuest.ProjectIndex & "_" & strDocFileName)
                         clsCommon.CopyFile(System.IO.Path.Combine(path, strDocFileName), missingFileName)
