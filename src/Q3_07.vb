@@ -155,8 +155,8 @@ Public Class Q3_07
                 ' "2_mogi3-project3.docx".
                 If strDataSourceName = System.IO.Path.Combine(resultFolderPath, "森のみどり会名簿.xlsx") Then
                     If _ExamQuest.IsRandom Then
-                        Dim missingFileName As String = System.IO.Path.Combine(resultFolderPath, _ExamQuest.ProjectIndex & "_" & strDocFileName)
-                        clsCommon.CopyFile(System.IO.Path.Combine(path, strDocFileName), missingFileName)
+                        Dim resultFileName As String = System.IO.Path.Combine(resultFolderPath, _ExamQuest.ProjectIndex & "_" & strDocFileName)
+                        clsCommon.CopyFile(System.IO.Path.Combine(path, strDocFileName), resultFileName)
                     Else
                         clsCommon.CopyFile(System.IO.Path.Combine(path, strDocFileName), System.IO.Path.Combine(resultFolderPath, strDocFileName))
                     End If
@@ -210,8 +210,8 @@ Public Class Q3_07
         Dim resourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(3)
 
         Dim prjB As String = "Building Blocks Midori.dotx"
-        Dim backVbaFile As String = System.IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), prjB)
-        Dim backupVbaFile As String = System.IO.Path.Combine(BackupFolderPath, prjB)
+        Dim buildingBlocksFile As String = System.IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), prjB)
+        Dim backupBuildingBlocksFile As String = System.IO.Path.Combine(BackupFolderPath, prjB)
 
         Dim mainForm As fomExam = fomExam
         Dim recordfile As String = "record3-3-1.txt"
@@ -236,8 +236,8 @@ Public Class Q3_07
 
         ' The template and its backup are removed only in ALL or Project review modes.
         If fomExam.ReviewMode = fomExam.ReviewModes.ALL OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project Then
-            If IO.File.Exists(backVbaFile) Then clsCommon.DeleteFile(backVbaFile, 0)
-            If IO.File.Exists(backupVbaFile) Then clsCommon.DeleteFile(backupVbaFile, 0)
+            If IO.File.Exists(buildingBlocksFile) Then clsCommon.DeleteFile(buildingBlocksFile, 0)
+            If IO.File.Exists(backupBuildingBlocksFile) Then clsCommon.DeleteFile(backupBuildingBlocksFile, 0)
         End If
 
     End Sub
