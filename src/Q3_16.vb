@@ -453,13 +453,13 @@ Public Class Q3_20
       Try
          'オブジェクトの取得
          Dim doc As Document = _Word.App.ActiveDocument
-         Dim count_borders As Integer
+         Dim count_sources As Integer
          Dim src As Source
 
          ' Exactly one source is required. Any other count returns False at once, without the
          ' closing log line.
-         count_borders = doc.Bibliography.Sources.Count
-         If count_borders <> 1 Then
+         count_sources = doc.Bibliography.Sources.Count
+         If count_sources <> 1 Then
             Return False
          End If
 
