@@ -90,7 +90,7 @@ Public Class Q3_13
         Try
 
             Dim themeFontFileName As String = "みなと図書館.xml"
-            Dim themeFontFile As String = IO.Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Fonts")
+            Dim themeFontFolder As String = IO.Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Fonts")
             Dim xml As New Xml.XmlDocument
             Dim xmlNameTable As XmlNameTable = xml.NameTable
             Dim xmlNamespaceManager As New XmlNamespaceManager(xmlNameTable)
@@ -98,9 +98,9 @@ Public Class Q3_13
 
             Dim doc As Word.Document = _Word.App.ActiveDocument
 
-            If themeFontFile.Length <= 0 Then Return False
-            If IO.File.Exists(IO.Path.Combine(themeFontFile, themeFontFileName)) Then
-                xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(themeFontFile, themeFontFileName)))
+            If themeFontFolder.Length <= 0 Then Return False
+            If IO.File.Exists(IO.Path.Combine(themeFontFolder, themeFontFileName)) Then
+                xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(themeFontFolder, themeFontFileName)))
                 ' If either node is missing, SelectSingleNode gives Nothing, the attribute access
                 ' raises, and the Catch records False.
                 Dim nodeMinorFontE = xml.SelectSingleNode("//a:minorFont/a:ea", xmlNamespaceManager)
@@ -110,14 +110,14 @@ Public Class Q3_13
             Else
                 ' If the Theme Fonts folder does not exist, GetFiles raises and the question is
                 ' marked wrong.
-                If IO.Directory.GetFiles(themeFontFile).Length > 0 Then
+                If IO.Directory.GetFiles(themeFontFolder).Length > 0 Then
                     Dim successNo As Integer = 0
-                    For Each fname In IO.Directory.GetFiles(themeFontFile)
+                    For Each fname In IO.Directory.GetFiles(themeFontFolder)
                         Dim finfo As New IO.FileInfo(fname)
                         ' The pattern is not anchored and its dot matches any character, so any
                         ' file name containing this text followed by digits qualifies.
                         If Regex.IsMatch(finfo.Name, "ユーザー定義 [0-9]+.xml") Then
-                            xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(themeFontFile, finfo.Name)))
+                            xml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(themeFontFolder, finfo.Name)))
                             Dim nodeMinorFontE = xml.SelectSingleNode("//a:minorFont/a:ea", xmlNamespaceManager)
                             If nodeMinorFontE.Attributes("typeface").Value = "游ゴシック" Then
                                 successNo = successNo + 1
