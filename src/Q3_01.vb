@@ -89,20 +89,20 @@ Public Class Q3_01
                 _App.CloseOffice(False)
                 'ここで問題3-02と3-02_Answer問題を削除、3-02をコピー
                 Dim strBotDotm As String = clsMos.GetTemplatesNormalFilePath(IsStoreOffice)
-                Dim resultDir2_02 As String = System.IO.Path.Combine(resultPath, "3-02")
-                Dim resultDirAns2_02 As String = System.IO.Path.Combine(resultPath, "3-02_Answer")
-                Dim strHistoryDir2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
-                Dim strHistoryDirAns2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
+                Dim resultDir3_02 As String = System.IO.Path.Combine(resultPath, "3-02")
+                Dim resultDirAns3_02 As String = System.IO.Path.Combine(resultPath, "3-02_Answer")
+                Dim strHistoryDir3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
+                Dim strHistoryDirAns3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
                 Dim strDotmSrc As String = ""
                 ' While running, the current Normal.dotm is kept under 3-02_Answer. The template
                 ' to restore comes from backup 3-02, or from the study folder's 3-02 at exam end.
                 If examFomExam.ExamEnd = False Then
                     If System.IO.File.Exists(strBotDotm) = True Then
-                        CopyFile(strBotDotm, System.IO.Path.Combine(strHistoryDirAns2_02, "Normal.dotm"))
+                        CopyFile(strBotDotm, System.IO.Path.Combine(strHistoryDirAns3_02, "Normal.dotm"))
                     End If
                 End If
                 If examFomExam.ExamEnd = False Then
-                    strDotmSrc = System.IO.Path.Combine(strHistoryDir2_02, "Normal.dotm") 'ファイルが存在しないケースも把握
+                    strDotmSrc = System.IO.Path.Combine(strHistoryDir3_02, "Normal.dotm") 'ファイルが存在しないケースも把握
                 Else
                     strDotmSrc = System.IO.Path.Combine(path, "3-02\Normal.dotm")
                 End If
@@ -114,17 +114,17 @@ Public Class Q3_01
                 ' At exam end every 3-02 and 3-02_Answer folder is removed, in both backup and
                 ' Result.
                 If examFomExam.ExamEnd = True Then
-                    If System.IO.Directory.Exists(strHistoryDir2_02) = True Then
-                        Directory.Delete(strHistoryDir2_02, True)
+                    If System.IO.Directory.Exists(strHistoryDir3_02) = True Then
+                        Directory.Delete(strHistoryDir3_02, True)
                     End If
-                    If System.IO.Directory.Exists(strHistoryDirAns2_02) = True Then
-                        Directory.Delete(strHistoryDirAns2_02, True)
+                    If System.IO.Directory.Exists(strHistoryDirAns3_02) = True Then
+                        Directory.Delete(strHistoryDirAns3_02, True)
                     End If
-                    If System.IO.Directory.Exists(resultDir2_02) = True Then
-                        Directory.Delete(resultDir2_02, True)
+                    If System.IO.Directory.Exists(resultDir3_02) = True Then
+                        Directory.Delete(resultDir3_02, True)
                     End If
-                    If System.IO.Directory.Exists(resultDirAns2_02) = True Then
-                        Directory.Delete(resultDirAns2_02, True)
+                    If System.IO.Directory.Exists(resultDirAns3_02) = True Then
+                        Directory.Delete(resultDirAns3_02, True)
                     End If
                 End If
 
@@ -167,18 +167,18 @@ Public Class Q3_01
             MyBase.AfterClose()
             If _IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse _ExamQuest.QuestNo = 2 Then
                 Dim strBotDotm As String = clsMos.GetTemplatesNormalFilePath(IsStoreOffice)
-                Dim Path2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
-                Dim PathAns2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
+                Dim Path3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
+                Dim PathAns3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
                 'dotmのバックアップは3-02_Answerにある
-                If System.IO.File.Exists(System.IO.Path.Combine(PathAns2_02, "Normal.dotm")) = True Then
+                If System.IO.File.Exists(System.IO.Path.Combine(PathAns3_02, "Normal.dotm")) = True Then
                     ' Drops the copy taken in AfterProject before the template is put back.
-                    DeleteFile(System.IO.Path.Combine(PathAns2_02, "Normal.dotm"), 0)
+                    DeleteFile(System.IO.Path.Combine(PathAns3_02, "Normal.dotm"), 0)
                 End If
                 ' A saved 3-02 template replaces Normal.dotm. Without one, Normal.dotm is just
                 ' deleted.
-                If System.IO.File.Exists(System.IO.Path.Combine(Path2_02, "Normal.dotm")) = True Then
+                If System.IO.File.Exists(System.IO.Path.Combine(Path3_02, "Normal.dotm")) = True Then
                     System.IO.File.Delete(strBotDotm)
-                    CopyFile(System.IO.Path.Combine(Path2_02, "Normal.dotm"), strBotDotm)
+                    CopyFile(System.IO.Path.Combine(Path3_02, "Normal.dotm"), strBotDotm)
                 Else
                     '3-02からは消した、3-02_Answerのコピーファイルは残している
                     System.IO.File.Delete(strBotDotm)

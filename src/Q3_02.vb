@@ -33,10 +33,10 @@ Public Class Q3_02
 
                 'バックアップしたときの履歴を3-02,3-02_Answerに持つのを吸収　
                 Dim strBotDotm As String = clsMos.GetTemplatesNormalFilePath(IsStoreOffice)
-                Dim resultDir2_02 As String = System.IO.Path.Combine(resultPath, "3-02")
-                Dim resultDirAns2_02 As String = System.IO.Path.Combine(resultPath, "3-02_Answer")
-                Dim strHistoryDir2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
-                Dim strHistoryDirAns2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
+                Dim resultDir3_02 As String = System.IO.Path.Combine(resultPath, "3-02")
+                Dim resultDirAns3_02 As String = System.IO.Path.Combine(resultPath, "3-02_Answer")
+                Dim strHistoryDir3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
+                Dim strHistoryDirAns3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
 
                 'dotmのバックアップは3-02_Answerにある
                 Dim strDotmSrc As String = ""
@@ -44,13 +44,13 @@ Public Class Q3_02
                 If examFomExam.ExamEnd = False Then
                     If System.IO.File.Exists(strBotDotm) = True Then
                         'バックアップ(念のため上書き)
-                        Call CopyFile(strBotDotm, System.IO.Path.Combine(strHistoryDirAns2_02, "Normal.dotm"))
+                        Call CopyFile(strBotDotm, System.IO.Path.Combine(strHistoryDirAns3_02, "Normal.dotm"))
                     End If
                 End If
                 If examFomExam.ExamEnd = False Then
                     ' During the exam the template comes from backup 3-02, at exam end from the
                     ' study folder. If the file is missing, Normal.dotm is left as is.
-                    strDotmSrc = System.IO.Path.Combine(strHistoryDir2_02, "Normal.dotm") 'ファイルが存在しないケースも把握
+                    strDotmSrc = System.IO.Path.Combine(strHistoryDir3_02, "Normal.dotm") 'ファイルが存在しないケースも把握
                 Else
                     strDotmSrc = System.IO.Path.Combine(path, "3-02\Normal.dotm")
                 End If
@@ -60,17 +60,17 @@ Public Class Q3_02
                 End If
                 ' At exam end the 3-02 working folders are removed from both backup and Result.
                 If examFomExam.ExamEnd = True Then
-                    If System.IO.Directory.Exists(strHistoryDir2_02) = True Then
-                        Directory.Delete(strHistoryDir2_02, True)
+                    If System.IO.Directory.Exists(strHistoryDir3_02) = True Then
+                        Directory.Delete(strHistoryDir3_02, True)
                     End If
-                    If System.IO.Directory.Exists(strHistoryDirAns2_02) = True Then
-                        Directory.Delete(strHistoryDirAns2_02, True)
+                    If System.IO.Directory.Exists(strHistoryDirAns3_02) = True Then
+                        Directory.Delete(strHistoryDirAns3_02, True)
                     End If
-                    If System.IO.Directory.Exists(resultDir2_02) = True Then
-                        Directory.Delete(resultDir2_02, True)
+                    If System.IO.Directory.Exists(resultDir3_02) = True Then
+                        Directory.Delete(resultDir3_02, True)
                     End If
-                    If System.IO.Directory.Exists(resultDirAns2_02) = True Then
-                        Directory.Delete(resultDirAns2_02, True)
+                    If System.IO.Directory.Exists(resultDirAns3_02) = True Then
+                        Directory.Delete(resultDirAns3_02, True)
                     End If
                 End If
             End If
@@ -84,14 +84,14 @@ Public Class Q3_02
             MyBase.AfterClose()
             If _IsReview = False OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse _ExamQuest.QuestNo = 2 Then
                 Dim strBotDotm As String = clsMos.GetTemplatesNormalFilePath(IsStoreOffice)
-                Dim Path2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
-                Dim PathAns2_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
+                Dim Path3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02")
+                Dim PathAns3_02 As String = System.IO.Path.Combine(strHistoryFolderPath, "3-02_Answer")
                 'dotmのバックアップは3-02_Answerにある
-                If System.IO.File.Exists(System.IO.Path.Combine(PathAns2_02, "Normal.dotm")) = True Then
-                    System.IO.File.Delete(System.IO.Path.Combine(PathAns2_02, "Normal.dotm"))
+                If System.IO.File.Exists(System.IO.Path.Combine(PathAns3_02, "Normal.dotm")) = True Then
+                    System.IO.File.Delete(System.IO.Path.Combine(PathAns3_02, "Normal.dotm"))
                 End If
                 ' Either branch deletes Normal.dotm, and here no template is copied back.
-                If System.IO.File.Exists(System.IO.Path.Combine(Path2_02, "Normal.dotm")) = True Then
+                If System.IO.File.Exists(System.IO.Path.Combine(Path3_02, "Normal.dotm")) = True Then
                     System.IO.File.Delete(strBotDotm)
                 Else
                     '3-02からは消した、3-02_Answerのコピーファイルは残している
