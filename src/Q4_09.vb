@@ -58,10 +58,10 @@ Public Class Q4_09
                         Dim strSql As String = ""
 
                         ' Read as shift_jis to match the encoding AfterProject writes with.
-                        Using writer As IO.StreamReader = New IO.StreamReader(dataSourcePath, System.Text.Encoding.GetEncoding("shift_jis"))
-                            filePath = writer.ReadLine()
-                            strSql = writer.ReadLine()
-                            writer.Close()
+                        Using reader As IO.StreamReader = New IO.StreamReader(dataSourcePath, System.Text.Encoding.GetEncoding("shift_jis"))
+                            filePath = reader.ReadLine()
+                            strSql = reader.ReadLine()
+                            reader.Close()
                         End Using
 
                         If String.IsNullOrEmpty(filePath) = False Then
@@ -94,10 +94,10 @@ Public Class Q4_09
                         Dim activeRecord As String = ""
                         Dim showCode As String = ""
 
-                        Using writer As IO.StreamReader = New IO.StreamReader(dataSettingPath, System.Text.Encoding.GetEncoding("shift_jis"))
-                            activeRecord = writer.ReadLine()
-                            showCode = writer.ReadLine()
-                            writer.Close()
+                        Using reader As IO.StreamReader = New IO.StreamReader(dataSettingPath, System.Text.Encoding.GetEncoding("shift_jis"))
+                            activeRecord = reader.ReadLine()
+                            showCode = reader.ReadLine()
+                            reader.Close()
                         End Using
 
                         If String.IsNullOrEmpty(activeRecord) = False Then
