@@ -270,7 +270,7 @@ Public Class Q4_09
         Dim dataSourcePath As String = IO.Path.Combine(strHistoryFolderPath, "4-09", dataSourceName)
         Dim tempFolderPath2 As String = IO.Path.Combine(strHistoryFolderPath, "4-09_files")
         Dim dataSettingPath As String = IO.Path.Combine(strHistoryFolderPath, "4-09", dataSettingSourceName)
-        Dim result4_09 As String = IO.Path.Combine(path, "divinglist.xlsx")
+        Dim divinglistPath As String = IO.Path.Combine(path, "divinglist.xlsx")
 
         If _IsReview Then
             If fomExam.ReviewMode = fomExam.ReviewModes.Target Then
@@ -281,8 +281,8 @@ Public Class Q4_09
         End If
 
 
-        If IO.File.Exists(result4_09) Then
-            Call clsCommon.DeleteFile(result4_09, 0)
+        If IO.File.Exists(divinglistPath) Then
+            Call clsCommon.DeleteFile(divinglistPath, 0)
         End If
 
         If IO.File.Exists(dataSourcePath) Then
