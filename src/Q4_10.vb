@@ -108,20 +108,20 @@ Public Class Q4_10
             Dim fileNormalOrg As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
             Dim resultDir = IO.Path.Combine(dirResultStudy, "4-10")
             Dim resultAnswerDir = IO.Path.Combine(dirResultStudy, "4-10_Answer")
-            Dim studyDir = IO.Path.Combine(dirHistoryBackup, "4-10")
-            Dim studyAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-10_Answer")
+            Dim backupDir = IO.Path.Combine(dirHistoryBackup, "4-10")
+            Dim backupAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-10_Answer")
             'Normalファイルが正常に存在する模擬試験（中断ではない）は回答フォルダに待避する
             Dim fileNormal As String = ""
             ' In mid-exam, the learner's current template is kept in 4-10_Answer, replacing any
             ' earlier copy.
             If IO.File.Exists(fileNormalOrg) AndAlso Not fom.ExamEnd Then
-                System.IO.File.Copy(fileNormalOrg, System.IO.Path.Combine(studyAnswerDir, "Normal.dotm"), True)
+                System.IO.File.Copy(fileNormalOrg, System.IO.Path.Combine(backupAnswerDir, "Normal.dotm"), True)
             End If
             ' The template is restored from the backup 4-10 folder in mid-exam, or from the
             ' desktop study 4-10 folder at the end. If that file is missing, the current template
             ' stays.
             If Not fom.ExamEnd Then
-                fileNormal = IO.Path.Combine(studyDir, "Normal.dotm")
+                fileNormal = IO.Path.Combine(backupDir, "Normal.dotm")
             Else
                 fileNormal = IO.Path.Combine(dirDesktopStudy, "4-10\Normal.dotm")
             End If
@@ -131,11 +131,11 @@ Public Class Q4_10
             ' At the end of the exam, the 4-10 work folders in both the backup and Result
             ' locations are removed.
             If fom.ExamEnd Then
-                If IO.Directory.Exists(studyDir) Then
-                    IO.Directory.Delete(studyDir, True)
+                If IO.Directory.Exists(backupDir) Then
+                    IO.Directory.Delete(backupDir, True)
                 End If
-                If IO.Directory.Exists(studyAnswerDir) Then
-                    IO.Directory.Delete(studyAnswerDir, True)
+                If IO.Directory.Exists(backupAnswerDir) Then
+                    IO.Directory.Delete(backupAnswerDir, True)
                 End If
                 If IO.Directory.Exists(resultDir) Then
                     IO.Directory.Delete(resultDir, True)
@@ -193,15 +193,15 @@ Public Class Q4_10
             'Normalテンプレートは学習・模擬試験の実行前に強制的に置き換えているため、
             'ここでは本問に関する部分のみ置換。
             Dim fileNormalOrg As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
-            Dim studyDir = IO.Path.Combine(dirHistoryBackup, "4-10")
-            Dim studyAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-10_Answer")
+            Dim backupDir = IO.Path.Combine(dirHistoryBackup, "4-10")
+            Dim backupAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-10_Answer")
             ' The answer template copy is discarded, and the template is put back from the backup
             ' 4-10 folder if present.
-            If IO.File.Exists(IO.Path.Combine(studyAnswerDir, "Normal.dotm")) Then
-                IO.File.Delete(IO.Path.Combine(studyAnswerDir, "Normal.dotm"))
+            If IO.File.Exists(IO.Path.Combine(backupAnswerDir, "Normal.dotm")) Then
+                IO.File.Delete(IO.Path.Combine(backupAnswerDir, "Normal.dotm"))
             End If
-            If IO.File.Exists(IO.Path.Combine(studyDir, "Normal.dotm")) Then
-                System.IO.File.Copy(IO.Path.Combine(studyDir, "Normal.dotm"), fileNormalOrg, True)
+            If IO.File.Exists(IO.Path.Combine(backupDir, "Normal.dotm")) Then
+                System.IO.File.Copy(IO.Path.Combine(backupDir, "Normal.dotm"), fileNormalOrg, True)
             End If
             ' The sample document and its backup are removed, except when reviewing in a mode
             ' other than Project.

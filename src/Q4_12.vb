@@ -18,11 +18,11 @@ Public Class Q4_12
         Dim fom As fomExam = fomExam
         Dim dirDesktopStudy = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim dirHistoryBackup = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
-        Dim dirResultBackup = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
-        Dim resultDir = IO.Path.Combine(dirResultBackup, "4-12")
-        Dim resultAnswerDir = IO.Path.Combine(dirResultBackup, "4-12_Answer")
-        Dim studyDir = IO.Path.Combine(dirHistoryBackup, "4-12")
-        Dim studyAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-12_Answer")
+        Dim dirResultStudy = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
+        Dim resultDir = IO.Path.Combine(dirResultStudy, "4-12")
+        Dim resultAnswerDir = IO.Path.Combine(dirResultStudy, "4-12_Answer")
+        Dim backupDir = IO.Path.Combine(dirHistoryBackup, "4-12")
+        Dim backupAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-12_Answer")
         'Wordの閉じる
         _App.CloseOffice(False)
         'Normalファイル復旧
@@ -32,12 +32,12 @@ Public Class Q4_12
         Dim fileNormal As String = ""
         ' In mid-exam, the learner's current template is kept in 4-12_Answer.
         If IO.File.Exists(fileNormalOrg) AndAlso Not fom.ExamEnd Then
-            System.IO.File.Copy(fileNormalOrg, System.IO.Path.Combine(studyAnswerDir, "Normal.dotm"), True)
+            System.IO.File.Copy(fileNormalOrg, System.IO.Path.Combine(backupAnswerDir, "Normal.dotm"), True)
         End If
         ' The template source is the backup 4-12 folder in mid-exam, or the desktop study 4-12
         ' folder at the end. If that file is missing, nothing is copied.
         If Not fom.ExamEnd Then
-            fileNormal = IO.Path.Combine(studyDir, "Normal.dotm")
+            fileNormal = IO.Path.Combine(backupDir, "Normal.dotm")
         Else
             fileNormal = IO.Path.Combine(dirDesktopStudy, "4-12\Normal.dotm")
         End If
@@ -46,11 +46,11 @@ Public Class Q4_12
         End If
         ' At the end of the exam, all four 4-12 work folders are removed.
         If fom.ExamEnd Then
-            If IO.Directory.Exists(studyDir) Then
-                IO.Directory.Delete(studyDir, True)
+            If IO.Directory.Exists(backupDir) Then
+                IO.Directory.Delete(backupDir, True)
             End If
-            If IO.Directory.Exists(studyAnswerDir) Then
-                IO.Directory.Delete(studyAnswerDir, True)
+            If IO.Directory.Exists(backupAnswerDir) Then
+                IO.Directory.Delete(backupAnswerDir, True)
             End If
             If IO.Directory.Exists(resultDir) Then
                 IO.Directory.Delete(resultDir, True)
@@ -77,13 +77,13 @@ Public Class Q4_12
                 'Normalテンプレートは学習・模擬試験の実行前に強制的に置き換えているため、
                 'ここでは本問に関する部分のみ置換。
                 Dim fileNormalOrg As String = clsMos.GetTemplatesNormalFilePath(clsCommon.IsStoreOffice)
-                Dim studyDir = IO.Path.Combine(dirHistoryBackup, "4-12")
-                Dim studyAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-12_Answer")
-                If IO.File.Exists(IO.Path.Combine(studyAnswerDir, "Normal.dotm")) Then
-                    IO.File.Delete(IO.Path.Combine(studyAnswerDir, "Normal.dotm"))
+                Dim backupDir = IO.Path.Combine(dirHistoryBackup, "4-12")
+                Dim backupAnswerDir = IO.Path.Combine(dirHistoryBackup, "4-12_Answer")
+                If IO.File.Exists(IO.Path.Combine(backupAnswerDir, "Normal.dotm")) Then
+                    IO.File.Delete(IO.Path.Combine(backupAnswerDir, "Normal.dotm"))
                 End If
-                If IO.File.Exists(IO.Path.Combine(studyDir, "Normal.dotm")) Then
-                    System.IO.File.Copy(IO.Path.Combine(studyDir, "Normal.dotm"),
+                If IO.File.Exists(IO.Path.Combine(backupDir, "Normal.dotm")) Then
+                    System.IO.File.Copy(IO.Path.Combine(backupDir, "Normal.dotm"),
                                         fileNormalOrg, True)
                 End If
             End If
