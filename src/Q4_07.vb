@@ -84,7 +84,7 @@ Public Class Q4_07
         Dim path As String = IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
 
         Dim strHistoryFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
-        Dim resultFolderPath As String = clsMosBase.GetResourcesFolderPath(4)
+        Dim resourcesFolderPath As String = clsMosBase.GetResourcesFolderPath(4)
 
         Call _App.CloseOffice(False)
 
