@@ -23,8 +23,8 @@ Public Class Q4_02
         Dim resultPath As String = ""
         Try
             With _Word.App.ActiveDocument
-                Dim numberOfPara As Word.Paragraphs = .Paragraphs
-                Dim count As Integer = numberOfPara.Count
+                Dim paras As Word.Paragraphs = .Paragraphs
+                Dim count As Integer = paras.Count
                 Dim xmlDoc As New XmlDocument
                 Dim nametable As XmlNameTable = xmlDoc.NameTable
                 Dim nsmgr As XmlNamespaceManager = New XmlNamespaceManager(nametable)
@@ -75,12 +75,12 @@ Public Class Q4_02
                 ' The flag is reused to record whether the target paragraph was found.
                 Istrue = False
                 For paraIndex = 1 To count
-                    Dim r = numberOfPara.Item(paraIndex).Range.Text
+                    Dim r = paras.Item(paraIndex).Range.Text
                     ' InStr returns 0 when the text is absent. The paraIndex <> count test keeps
                     ' Item(paraIndex + 1) in range, so a match in the last paragraph is treated as
                     ' "other".
                     If (InStr(r, "カレーベース") AndAlso paraIndex <> count) Then
-                        If (InStr(numberOfPara.Item(paraIndex + 1).Range.Text, "あいびき肉") > 0) Then
+                        If (InStr(paras.Item(paraIndex + 1).Range.Text, "あいびき肉") > 0) Then
                             Dim para As String = r
                             ' InStr and Characters are both 1-based, so the six characters from the
                             ' match start are checked. Example: a match at 3 checks characters 3
@@ -96,8 +96,8 @@ Public Class Q4_02
                     ElseIf (InStr(r, "カレーベース")) Then
                         Dim para As String = r
                         For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 4
-                            result.AddResult(Not numberOfPara.Item(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
-                            result.AddResult(numberOfPara.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = 0)
+                            result.AddResult(Not paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
+                            result.AddResult(paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = 0)
                         Next
                     End If
                 Next
