@@ -94,29 +94,29 @@ Public Class Q4_Pj2Base
             If Not _IsReview OrElse fomExam.ReviewMode = fomExam.ReviewModes.Project OrElse _ExamQuest.QuestNo = 9 Then
                 Dim throughFolder As String = ""
                 Dim throughFiles As String = ""
-                Dim throughPicture As String = "divinglist.xlsx"
-                Dim throughPicturePath As String = Path.Combine(studyPath, throughPicture)
-                Dim throughPictureRes As String = Path.Combine(resFilesPath, throughPicture)
-                Dim throughPictureDesk As String = Path.Combine(studyPath, throughPicture)
-                Dim throughPictureBackUp As String = Path.Combine(strHistoryFolderPath, throughPicture)
-                If File.Exists(throughPictureBackUp) Then
-                    If File.Exists(throughPictureDesk) Then
-                        If Not File.Exists(throughPicturePath) Then
-                            CopyFile(throughPictureRes, throughPicturePath)
+                Dim workbookName As String = "divinglist.xlsx"
+                Dim workbookPath As String = Path.Combine(studyPath, workbookName)
+                Dim workbookRes As String = Path.Combine(resFilesPath, workbookName)
+                Dim workbookDesk As String = Path.Combine(studyPath, workbookName)
+                Dim workbookBackUp As String = Path.Combine(strHistoryFolderPath, workbookName)
+                If File.Exists(workbookBackUp) Then
+                    If File.Exists(workbookDesk) Then
+                        If Not File.Exists(workbookPath) Then
+                            CopyFile(workbookRes, workbookPath)
                         End If
                     Else
-                        If Not File.Exists(throughPicturePath) Then
-                            CopyFile(throughPictureBackUp, throughPicturePath)
+                        If Not File.Exists(workbookPath) Then
+                            CopyFile(workbookBackUp, workbookPath)
                         End If
                     End If
                 Else
-                    If File.Exists(throughPictureDesk) Then
-                        If Not File.Exists(throughPicturePath) Then
-                            CopyFile(throughPictureBackUp, throughPicturePath)
+                    If File.Exists(workbookDesk) Then
+                        If Not File.Exists(workbookPath) Then
+                            CopyFile(workbookBackUp, workbookPath)
                         End If
                     Else
-                        If Not File.Exists(throughPicturePath) Then
-                            CopyFile(throughPictureRes, throughPicturePath)
+                        If Not File.Exists(workbookPath) Then
+                            CopyFile(workbookRes, workbookPath)
                         End If
                     End If
                 End If
