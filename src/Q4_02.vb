@@ -49,10 +49,10 @@ Public Class Q4_02
                 Dim Istrue = False
                 ' Only the "NewMacros" module is graded. Its first line must be the Sub header, or
                 ' "Option Explicit" followed by it.
-                If (CInt(.VBProject.VBComponents.Count) > 0) Then
+                If (.VBProject.VBComponents.Count > 0) Then
                     Dim codeString As New List(Of String)
                     For i As Integer = 1 To .VBProject.VBComponents.Count
-                        With .VBProject.VBComponents.Item(CObj(i))
+                        With .VBProject.VBComponents.Item(i)
                             Select Case .CodeModule.Name
                                 Case "NewMacros"
                                     codeString = GetMacroCodeList(.CodeModule)
