@@ -252,11 +252,11 @@ Public Class Q4_05
             If Not frm.ExamEnd Then
                 If IO.File.Exists(normalTemplateFromPath) Then
                     If Not IO.File.Exists(normalOpenXmlPathAnswer) Then
-                        Dim folderpath4 As String = IO.Path.Combine(IO.Path.Combine(strHistoryFolderPath, "4-07_Answer"))
+                        Dim folderpath4 As String = IO.Path.Combine(strHistoryFolderPath, "4-07_Answer")
                         IO.Directory.CreateDirectory(folderpath4)
                     End If
 
-                    CopyFile(normalTemplateFromPath, IO.Path.Combine(IO.Path.Combine(strHistoryFolderPath, "4-07_Answer", "Normal.dotm")))
+                    CopyFile(normalTemplateFromPath, IO.Path.Combine(strHistoryFolderPath, "4-07_Answer", "Normal.dotm"))
                 End If
             End If
 

@@ -49,11 +49,11 @@ Public Class Q4_07
                 If IO.File.Exists(normalFilePath) Then
                     ' CreateDirectory does nothing when the folder already exists.
                     If IO.File.Exists(tempNormalFilePath2) = False Then
-                        IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.Combine(strHistoryFolderPath, "4-07_Answer")))
+                        IO.Directory.CreateDirectory(IO.Path.Combine(strHistoryFolderPath, "4-07_Answer"))
                     End If
                     ' The answer copy must be taken before the restore below, because the restore
                     ' overwrites the live template.
-                    Call clsCommon.CopyFile(normalFilePath, IO.Path.Combine(IO.Path.Combine(strHistoryFolderPath, "4-07_Answer", "Normal.dotm")))
+                    Call clsCommon.CopyFile(normalFilePath, IO.Path.Combine(strHistoryFolderPath, "4-07_Answer", "Normal.dotm"))
                 End If
             End If
 
