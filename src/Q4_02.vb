@@ -81,7 +81,6 @@ Public Class Q4_02
                     ' "other".
                     If (InStr(r, "カレーベース") AndAlso paraIndex <> count) Then
                         If (InStr(paras.Item(paraIndex + 1).Range.Text, "あいびき肉") > 0) Then
-                            Dim para As String = r
                             ' InStr and Characters are both 1-based, so the six characters from the
                             ' match start are checked. Example: a match at 3 checks characters 3
                             ' to 8.
@@ -94,7 +93,6 @@ Public Class Q4_02
                             Istrue = True
                         End If
                     ElseIf (InStr(r, "カレーベース")) Then
-                        Dim para As String = r
                         For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 4
                             result.AddResult(Not paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
                             result.AddResult(paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = 0)
@@ -126,7 +124,6 @@ Public Class Q4_02
                 ' Reads the code of the NewMacros module, the one Mark matched by name.
                 Dim codeString As List(Of String) = GetMacroCodeList(.VBProject.VBComponents.Item("NewMacros").CodeModule)
                 Dim lineString As New List(Of String)
-                Dim tempLineString As New List(Of String)
 
                 ' Recordings longer than 54 lines, or 55 with Option Explicit, are rejected before
                 ' any comparison.

@@ -48,8 +48,7 @@ Public Class Q4_24
                 End If
                 ' Only the first matching paragraph is checked before the loop exits.
                 If check Then
-                    Dim strTemp As String = node.ParentNode.ParentNode.InnerText
-                    result.AddResult(strTemp.Contains("3"))
+                    result.AddResult(node.ParentNode.ParentNode.InnerText.Contains("3"))
                     Exit For
                 End If
             Next
