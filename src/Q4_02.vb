@@ -95,7 +95,7 @@ Public Class Q4_02
                     ElseIf (InStr(r, "カレーベース")) Then
                         For k = InStr(r, "カレーベース") - 1 To InStr(r, "カレーベース") + 4
                             result.AddResult(Not paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Bold)
-                            result.AddResult(paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = 0)
+                            result.AddResult(paras.Item(paraIndex).Range.Characters.Item(k + 1).Font.Borders.Item(1).LineStyle = Word.WdLineStyle.wdLineStyleNone)
                         Next
                     End If
                 Next

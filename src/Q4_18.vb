@@ -56,13 +56,13 @@ Public Class Q4_18
                     For i = idx To strRange.IndexOf("佐") + 6
                         Select Case i
                             ' These five characters must be single-underlined, bold and italic in
-                            ' automatic colour (-16777216 is wdColorAutomatic).
+                            ' automatic colour.
                             Case 139, 140, 141, 142, 143
                                 If Paras(CtlInt).Range.Characters(i).Font.Underline = Word.WdUnderline.wdUnderlineSingle AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Name = "游明朝" AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Size = 10.5 AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Bold = True AndAlso
-                                Paras(CtlInt).Range.Characters(i).Font.Color = -16777216 AndAlso
+                                Paras(CtlInt).Range.Characters(i).Font.Color = Word.WdColor.wdColorAutomatic AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Italic = True Then
                                     iCnt23 = iCnt23 + 1
                                 End If
@@ -73,7 +73,7 @@ Public Class Q4_18
                                 Paras(CtlInt).Range.Characters(i).Font.Name = "游明朝" AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Size = 10.5 AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Bold = False AndAlso
-                                Paras(CtlInt).Range.Characters(i).Font.Color = -16777216 AndAlso
+                                Paras(CtlInt).Range.Characters(i).Font.Color = Word.WdColor.wdColorAutomatic AndAlso
                                 Paras(CtlInt).Range.Characters(i).Font.Italic = True Then
                                     iCnt23 = iCnt23 + 1
                                 End If
@@ -103,7 +103,7 @@ Public Class Q4_18
                         Paras(CtlInt).Range.Characters(i).Font.Name = "游明朝" AndAlso
                         Paras(CtlInt).Range.Characters(i).Font.Size = 10.5 AndAlso
                         Paras(CtlInt).Range.Characters(i).Font.Bold = True AndAlso
-                        Paras(CtlInt).Range.Characters(i).Font.Color = -16777216 AndAlso
+                        Paras(CtlInt).Range.Characters(i).Font.Color = Word.WdColor.wdColorAutomatic AndAlso
                         Paras(CtlInt).Range.Characters(i).Font.Italic = False Then
                             iCnt24 = iCnt24 + 1
                         End If
