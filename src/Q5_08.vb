@@ -18,12 +18,12 @@ Public Class Q5_08
                 clsMos._StudyDocumentsFolderName,
                 clsMos._StudyFolderName)
 
-            Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim backupFileName As String = "Building Blocks Volunteer.dotx"
             Dim backupFilePath As String = Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), backupFileName)
             Dim resultFolderPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim copiedFileName As String = "Building Blocks Volunteer.dotx"
-            Dim copiedFilePath As String = Path.Combine(studyResultFolderPath, copiedFileName)
+            Dim copiedFilePath As String = Path.Combine(historyFolderPath, copiedFileName)
             Dim exam = fomExam
             ' Office is closed before the template is copied or deleted, so Word is no longer
             ' running when the file is touched.
@@ -31,8 +31,8 @@ Public Class Q5_08
             ' The backup copy is made only while the exam is still running. The delete below runs
             ' either way, so the template never stays in the building blocks folder.
             If exam.ExamEnd = False Then
-                If Directory.Exists(studyResultFolderPath) = False Then
-                    Directory.CreateDirectory(studyResultFolderPath)
+                If Directory.Exists(historyFolderPath) = False Then
+                    Directory.CreateDirectory(historyFolderPath)
                 End If
                 ' If the trainee never saved the template, nothing is copied.
                 If File.Exists(backupFilePath) Then
@@ -55,7 +55,7 @@ Public Class Q5_08
            clsMos._StudyDocumentsFolderName,
            clsMos._StudyFolderName)
 
-        Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
         Dim backupFileName As String = "Building Blocks Volunteer.dotx"
         Dim backupFilePath As String = Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), backupFileName)
 
@@ -65,8 +65,8 @@ Public Class Q5_08
                 If File.Exists(backupFilePath) Then
                     File.Delete(backupFilePath)
                 End If
-                If File.Exists(Path.Combine(studyResultFolderPath, backupFileName)) Then
-                    File.Delete(Path.Combine(studyResultFolderPath, backupFileName))
+                If File.Exists(Path.Combine(historyFolderPath, backupFileName)) Then
+                    File.Delete(Path.Combine(historyFolderPath, backupFileName))
                 End If
             End If
         Catch ex As Exception

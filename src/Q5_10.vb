@@ -20,20 +20,20 @@ Public Class Q5_10
                 Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                 clsMos._StudyDocumentsFolderName,
                 clsMos._StudyFolderName)
-            Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
             Dim backupFileName As String = "登録フォーム配色.xml"
             Dim backupFilePath As String = Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Colors", backupFileName)
             Dim copiedFileName As String = "登録フォーム配色.xml"
-            Dim copiedFilePath As String = Path.Combine(studyResultFolderPath, copiedFileName)
+            Dim copiedFilePath As String = Path.Combine(historyFolderPath, copiedFileName)
 
             Dim exam = fomExam
             _App.CloseOffice(False)
 
             ' The copy is made only while the exam is running. The delete runs either way.
             If exam.ExamEnd = False Then
-                If Directory.Exists(studyResultFolderPath) = False Then
-                    Directory.CreateDirectory(studyResultFolderPath)
+                If Directory.Exists(historyFolderPath) = False Then
+                    Directory.CreateDirectory(historyFolderPath)
                 End If
                 If File.Exists(backupFilePath) Then
                     clsCommon.CopyFile(backupFilePath, copiedFilePath)
@@ -49,7 +49,7 @@ Public Class Q5_10
     ''' on every close.
     ''' </summary>
     Public Overrides Sub AfterClose()
-        Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
         Dim backupFileName As String = "登録フォーム配色.xml"
         Dim backupFilePath As String = Path.Combine(clsMos.GetTemplatesDocumentThemesFolderPath(clsCommon.IsStoreOffice), "Theme Colors", backupFileName)
@@ -58,8 +58,8 @@ Public Class Q5_10
             clsCommon.DeleteFile(backupFilePath, 0)
         End If
 
-        If File.Exists(Path.Combine(studyResultFolderPath, backupFileName)) Then
-            clsCommon.DeleteFile(Path.Combine(studyResultFolderPath, backupFileName), 0)
+        If File.Exists(Path.Combine(historyFolderPath, backupFileName)) Then
+            clsCommon.DeleteFile(Path.Combine(historyFolderPath, backupFileName), 0)
         End If
     End Sub
 

@@ -17,7 +17,7 @@ Public Class Q5_11
                 clsMos._StudyDocumentsFolderName,
                 clsMos._StudyFolderName)
 
-        Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
         'スタイルフォルダーに存在するdotxファイルを対象とした場合
         Dim backupFilePath As String = Path.Combine(clsMos.GetQuickStylesPath(clsCommon.IsStoreOffice), "旅行しおり.dotx")
@@ -33,19 +33,19 @@ Public Class Q5_11
         If exam.ExamEnd Then
             baseFolderPath = Path.Combine(sStudyDocumentsFilderPath, "QuickStyles")
         Else
-            baseFolderPath = Path.Combine(studyResultFolderPath, "QuickStyles")
+            baseFolderPath = Path.Combine(historyFolderPath, "QuickStyles")
         End If
 
         ' While the exam runs, "旅行しおり.dotx" is backed up to the history folder. It is then deleted
         ' from the quick styles folder in every case.
         If exam.ExamEnd = False Then
-            If Directory.Exists(studyResultFolderPath) = False Then
-                Directory.CreateDirectory(studyResultFolderPath)
+            If Directory.Exists(historyFolderPath) = False Then
+                Directory.CreateDirectory(historyFolderPath)
             End If
 
             'スタイルフォルダーに存在するdotxファイルを対象とした場合
             Dim copiedFileName As String = "旅行しおり.dotx"
-            Dim copiedFilePath As String = Path.Combine(studyResultFolderPath, copiedFileName)
+            Dim copiedFilePath As String = Path.Combine(historyFolderPath, copiedFileName)
             If File.Exists(backupFilePath) Then
                 clsCommon.CopyFile(backupFilePath, copiedFilePath)
             End If
@@ -77,7 +77,7 @@ Public Class Q5_11
            Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
            clsMos._StudyDocumentsFolderName,
            clsMos._StudyFolderName)
-        Dim studyResultFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+        Dim historyFolderPath As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
 
         Dim resourceFolderPath As String = clsMosBase.GetResourcesFolderPath(5)
         _App.CloseOffice(False)
@@ -93,8 +93,8 @@ Public Class Q5_11
                     clsCommon.DeleteFile(backupFilePath, 0)
                 End If
 
-                If File.Exists(Path.Combine(studyResultFolderPath, backupFileName)) Then
-                    clsCommon.DeleteFile(Path.Combine(studyResultFolderPath, backupFileName), 0)
+                If File.Exists(Path.Combine(historyFolderPath, backupFileName)) Then
+                    clsCommon.DeleteFile(Path.Combine(historyFolderPath, backupFileName), 0)
                 End If
             End If
             ' The registry value is cleared under the question 14 condition, the same test used in
