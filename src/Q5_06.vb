@@ -96,10 +96,10 @@ Public Class Q5_06
             Dim resultFolderPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             ' After the exam only the Result copy of the record is removed. The backup copy is
             ' removed in AfterClose.
-            Dim historyLegalFilePath As String = IO.Path.Combine(resultFolderPath, legalFileName)
+            Dim resultLegalFilePath As String = IO.Path.Combine(resultFolderPath, legalFileName)
             If mainForm.ExamEnd Then
-                If System.IO.File.Exists(historyLegalFilePath) Then
-                    clsCommon.DeleteFile(historyLegalFilePath, 0)
+                If System.IO.File.Exists(resultLegalFilePath) Then
+                    clsCommon.DeleteFile(resultLegalFilePath, 0)
                 End If
 
             End If
