@@ -64,10 +64,10 @@ Public Class Q5_07
         ' before the exam ends and at exam end their Result copies are removed. The live copies
         ' are always deleted.
         If Not isTask Then
-            Const cabinetFileName As String = "Building Blocks Volunteer.dotx"
-            Dim resouceFilePath As String = IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), cabinetFileName)
-            Dim backupFilePath As String = IO.Path.Combine(historyFolderPath, cabinetFileName)
-            Dim resultFilePath As String = IO.Path.Combine(resultFolderPath, cabinetFileName)
+            Const buildingBlocksFileName As String = "Building Blocks Volunteer.dotx"
+            Dim resouceFilePath As String = IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), buildingBlocksFileName)
+            Dim backupFilePath As String = IO.Path.Combine(historyFolderPath, buildingBlocksFileName)
+            Dim resultFilePath As String = IO.Path.Combine(resultFolderPath, buildingBlocksFileName)
 
             '閉じる
             Me._App.CloseOffice(False)
@@ -137,8 +137,8 @@ Public Class Q5_07
         Dim path As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim historyFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
-        Const cabinetFileName As String = "Building Blocks Volunteer.dotx"
-        Dim resouceFilePath As String = IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), cabinetFileName)
+        Const buildingBlocksFileName As String = "Building Blocks Volunteer.dotx"
+        Dim resouceFilePath As String = IO.Path.Combine(clsMos.GetDocumentBuildingBlocksFolderPath(clsCommon.IsStoreOffice), buildingBlocksFileName)
 
         '閉じる
         Me._App.CloseOffice(False)
@@ -168,8 +168,8 @@ Public Class Q5_07
                     If File.Exists(resouceFilePath) Then
                         clsCommon.DeleteFile(resouceFilePath, 0)
                     End If
-                    If File.Exists(IO.Path.Combine(historyFolderPath, cabinetFileName)) Then
-                        clsCommon.DeleteFile(IO.Path.Combine(historyFolderPath, cabinetFileName), 0)
+                    If File.Exists(IO.Path.Combine(historyFolderPath, buildingBlocksFileName)) Then
+                        clsCommon.DeleteFile(IO.Path.Combine(historyFolderPath, buildingBlocksFileName), 0)
                     End If
 
                 End If
