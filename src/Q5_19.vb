@@ -25,12 +25,12 @@ Public Class Q5_19
         ' A missing or unparsable vbaData.xml records a failure, but marking still continues into
         ' the second Try.
         Try
-            Dim xparg As New Xml.XmlDocument()
+            Dim xdoc As New Xml.XmlDocument()
             Dim frm As fomExam = My.Forms.fomExam
 
             outDir = IO.Path.Combine(StudyCurrentFolderPath, "__" & _Word.App.ActiveDocument.Name)
             If outDir.Length <= 0 Then Return False
-            xparg.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(outDir, "word\vbaData.xml")))
+            xdoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(outDir, "word\vbaData.xml")))
 
         Catch ex As Exception
             ret.AddResult(False)
