@@ -254,40 +254,40 @@ Public Class Q5_25
                 ' The next run whose text contains 様 counts one and clears it. The flag is never
                 ' reset between paragraphs or between the two passes.
                 For Each ota As Xml.XmlNode In oPA
-                    Dim olHyperlink As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
-                    For Each oH As Xml.XmlNode In olHyperlink
-                        If Not oH.Item("w:instrText") Is Nothing AndAlso oH.Item("w:instrText").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
+                    Dim olRun As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
+                    For Each oRun As Xml.XmlNode In olRun
+                        If Not oRun.Item("w:instrText") Is Nothing AndAlso oRun.Item("w:instrText").InnerText.Trim.Length > 0 Then
+                            If clsOfficeQuest.IsInnerStr(oRun.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oRun.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
                                 intMergeFile = 1
                             End If
                         End If
-                        If Not oH.Item("w:t") Is Nothing AndAlso oH.Item("w:t").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:t").InnerText, "様") And intMergeFile = 1 Then
+                        If Not oRun.Item("w:t") Is Nothing AndAlso oRun.Item("w:t").InnerText.Trim.Length > 0 Then
+                            If clsOfficeQuest.IsInnerStr(oRun.Item("w:t").InnerText, "様") And intMergeFile = 1 Then
                                 nCnt += 1
                                 intMergeFile = 0
                             End If
                         End If
-                    Next oH
+                    Next oRun
                 Next ota
 
                 ' Second pass over paragraphs in top-level table cells. Paragraphs nested any
                 ' deeper are not scanned by either pass.
                 Dim oPA1 As Xml.XmlNodeList = oXDoc.SelectNodes("//w:document/w:body/w:tbl/w:tr/w:tc/w:p", oNsmgr)
                 For Each ota As Xml.XmlNode In oPA1
-                    Dim olHyperlink As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
-                    For Each oH As Xml.XmlNode In olHyperlink
-                        If Not oH.Item("w:instrText") Is Nothing AndAlso oH.Item("w:instrText").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oH.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
+                    Dim olRun As Xml.XmlNodeList = ota.SelectNodes("w:r", oNsmgr)
+                    For Each oRun As Xml.XmlNode In olRun
+                        If Not oRun.Item("w:instrText") Is Nothing AndAlso oRun.Item("w:instrText").InnerText.Trim.Length > 0 Then
+                            If clsOfficeQuest.IsInnerStr(oRun.Item("w:instrText").InnerText.Trim, "MERGEFIELD 氏名") OrElse clsOfficeQuest.IsInnerStr(oRun.Item("w:instrText").InnerText.Trim, "MERGEFIELD ""氏名""") Then
                                 intMergeFile = 1
                             End If
                         End If
-                        If Not oH.Item("w:t") Is Nothing AndAlso oH.Item("w:t").InnerText.Trim.Length > 0 Then
-                            If clsOfficeQuest.IsInnerStr(oH.Item("w:t").InnerText, "様") And intMergeFile = 1 Then
+                        If Not oRun.Item("w:t") Is Nothing AndAlso oRun.Item("w:t").InnerText.Trim.Length > 0 Then
+                            If clsOfficeQuest.IsInnerStr(oRun.Item("w:t").InnerText, "様") And intMergeFile = 1 Then
                                 nCnt += 1
                                 intMergeFile = 0
                             End If
                         End If
-                    Next oH
+                    Next oRun
                 Next ota
                 ' Exactly two field-and-様 pairs pass. Three pairs fail just as one does.
                 objRes.AddResult(nCnt = 2)
