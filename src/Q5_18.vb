@@ -36,7 +36,7 @@ Public Class Q5_18
                 Dim newText As String = d.TablesOfFigures(1).Range.Sentences(1).Text
                 ret.AddResult(d.TablesOfFigures.Count = 1)
                 ret.AddResult(d.TablesOfFigures(1).UseHeadingStyles = False)
-                ret.AddResult(d.TablesOfFigures(1).TabLeader = 1)
+                ret.AddResult(d.TablesOfFigures(1).TabLeader = Word.WdTabLeader.wdTabLeaderDots)
                 ' The first sentence must match exactly, including the tab, page number 1 and the
                 ' trailing paragraph mark.
                 ret.AddResult(d.TablesOfFigures(1).Range.Sentences(1).Text = "図 1ブーランジェリー城川「ビーフコロッケサンド」" & Microsoft.VisualBasic.vbTab & "1" & Microsoft.VisualBasic.vbCr)
