@@ -34,7 +34,7 @@ Public Class Q5_06
         '採点中の場合
         If File.Exists(legal) Then
             Using sr As New StreamReader(legal, System.Text.Encoding.GetEncoding("shift_jis"))
-                Dim status As String = sr.ReadToEnd().ToString()
+                Dim status As String = sr.ReadToEnd()
                 ' Val takes the leading number, so "0", empty or non-numeric text gives False and
                 ' "1" gives True.
                 If Val(status) = 0 Then
