@@ -22,7 +22,6 @@ Public Class Q5_13
             Dim xdoc As New XmlDocument()
             Dim nt As XmlNameTable = xdoc.NameTable
             Dim nsmgr As New XmlNamespaceManager(nt)
-            Dim xsoc As New XmlDocument()
             xdoc.LoadXml(_Word.App.ActiveDocument.WordOpenXML)
             Dim activeDoc As Document = _Word.App.ActiveDocument
 
